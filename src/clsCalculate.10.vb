@@ -2,11 +2,11 @@ Imports Microsoft.VisualBasic.FileIO
 Imports MySql.Data.MySqlClient
 Imports System.Math
 Imports System.Windows.Forms
-Imports cspRefInterface
-Imports cspCalculateStructure.clsCalculateStructure
-Imports cspModCommon.modCommon
-Imports cspModCommon
-Imports cspModels.clsModels
+Imports pelnodexRefInterface
+Imports ixdeRelStructure.clsCalculateStructure
+Imports pelnodexModCommon.modCommon
+Imports pelnodexModCommon
+Imports pelnodexModels.clsModels
 
 Partial Public Class clsCalculate
     Public Function injukReadFromChart(ByRef wjR As wjtRecord, ByVal Chart As String, ByVal Yuhyung As String,

@@ -1,10 +1,10 @@
 Option Explicit On
 
-Imports cspModCommon.modCommon
+Imports pelnodexModCommon.modCommon
 Imports MySql.Data.MySqlClient
-Imports cspModels.models
-Imports cspCalculateStructure.clsCalculateStructure
-Imports cspVarsetup.modVars
+Imports pelnodexModels.models
+Imports ixdeRelStructure.clsCalculateStructure
+Imports pelnodexVarSetup.modVars
 
 Partial Public Class clsCalculate
 

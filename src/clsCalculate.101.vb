@@ -2,10 +2,10 @@ Option Strict Off
 Option Explicit On
 
 Imports System.Math
-Imports cspModCommon.modCommon
-Imports cspCalculateStructure.clsCalculateStructure
-Imports cspModels.modelNames
-Imports cspModels
+Imports pelnodexModCommon.modCommon
+Imports ixdeRelStructure.clsCalculateStructure
+Imports pelnodexModels.modelNames
+Imports pelnodexModels
 
 Partial Public Class clsCalculate
 	

@@ -2,12 +2,12 @@ Option Strict Off
 Option Explicit On
 
 Imports MySql.Data.MySqlClient
-Imports cspCalculateStructure.clsCalculateStructure
-Imports cspModCommon.modCommon
-Imports cspModels
+Imports ixdeRelStructure.clsCalculateStructure
+Imports pelnodexModCommon.modCommon
+Imports pelnodexModels
 Imports System.Data.SqlClient
 Imports System.Math
-Imports cspVarSetup
+Imports pelnodexVarSetup
 
 Partial Public Class clsCalculate
 

@@ -1,8 +1,8 @@
-Imports cspModCommon
+Imports pelnodexModCommon
 
 Partial Public Class clsCalculate
 
-    Private Sub bonCalculateSetting(ByRef totR As cspCalculateStructure.clsCalculateStructure.totalRecord, ByRef swR As cspCalculateStructure.clsCalculateStructure.swRecord, ByRef kbysR As cspCalculateStructure.clsCalculateStructure.kibonRecord,
+    Private Sub bonCalculateSetting(ByRef totR As ixdeRelStructure.clsCalculateStructure.totalRecord, ByRef swR As ixdeRelStructure.clsCalculateStructure.swRecord, ByRef kbysR As ixdeRelStructure.clsCalculateStructure.kibonRecord,
                                     ByRef Weibgu As String,
                                     ByRef Yuhyung As String, ByRef Ymd As String, ByRef oJy As String, ByRef Gongsang As String)
 
@@ -53,7 +53,7 @@ Partial Public Class clsCalculate
         End If
 
         If UCase(swR.Sw13) = "Y" Or UCase(swR.Sw13) = "S" Then
-            Call cspModCommon.clsCalcModule.보훈감면환자계산(swR.Sw13, swR.보훈감면환자, totR.bonKumak, totR.hyBonKumak, totR.covidBonKumak, totR.jiwonKumak, totR.bChungKumak, totR.pBonKumak, totR.pBChungKumak, totR.exemptKumak, False)
+            Call pelnodexModCommon.clsCalcModule.보훈감면환자계산(swR.Sw13, swR.보훈감면환자, totR.bonKumak, totR.hyBonKumak, totR.covidBonKumak, totR.jiwonKumak, totR.bChungKumak, totR.pBonKumak, totR.pBChungKumak, totR.exemptKumak, False)
         End If
 
     End Sub

@@ -1,7 +1,7 @@
 Option Strict On
 Option Explicit On
-Imports cspCalculateStructure.clsCalculateStructure
-Imports cspModCommon.modCommon
+Imports ixdeRelStructure.clsCalculateStructure
+Imports pelnodexModCommon.modCommon
 
 Partial Public Class clsCalculate
 

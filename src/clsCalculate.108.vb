@@ -1,5 +1,5 @@
-Imports cspCalculateStructure.clsCalculateStructure
-Imports cspModCommon
+Imports ixdeRelStructure.clsCalculateStructure
+Imports pelnodexModCommon
 
 Partial Public Class clsCalculate
 

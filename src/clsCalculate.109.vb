@@ -1,4 +1,4 @@
-Imports cspCalculateStructure
+Imports ixdeRelStructure
 
 Partial Public Class clsCalculate
     ''' <summary>

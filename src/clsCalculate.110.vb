@@ -1,4 +1,4 @@
-Imports cspModCommon
+Imports pelnodexModCommon
 
 Partial Public Class clsCalculate
 
@@ -6,7 +6,7 @@ Partial Public Class clsCalculate
     ''' Sends fee category Inx to its sub-records on sntR, with column filters deciding which
     ''' sub-record gets each column.
     ''' </summary>
-    Public Sub sntSubRecordSettingH(ByRef Inx As Integer, ByRef sntR As cspCalculateStructure.clsCalculateStructure.snTotalRecord, ByRef hkR(,) As cspCalculateStructure.clsCalculateStructure.hKumakRecord, ByRef totR As cspCalculateStructure.clsCalculateStructure.totalRecord, ByRef Yuhyung As String, ByRef Sw26 As String)
+    Public Sub sntSubRecordSettingH(ByRef Inx As Integer, ByRef sntR As ixdeRelStructure.clsCalculateStructure.snTotalRecord, ByRef hkR(,) As ixdeRelStructure.clsCalculateStructure.hKumakRecord, ByRef totR As ixdeRelStructure.clsCalculateStructure.totalRecord, ByRef Yuhyung As String, ByRef Sw26 As String)
         Select Case Inx
             Case 1 ' 진료 (진찰)
                 ' jinBon plus trafficBon is passed as one fixed patient share.
@@ -57,9 +57,9 @@ Partial Public Class clsCalculate
     ''' patient (bon) and insurer (chung) at bonPercent.
     ''' </summary>
     Public Sub hmKumakSeek(ByRef bonIndex As String, _
-                           ByRef hkR(,) As cspCalculateStructure.clsCalculateStructure.hKumakRecord, _
+                           ByRef hkR(,) As ixdeRelStructure.clsCalculateStructure.hKumakRecord, _
                            ByRef hCode As Integer, _
-                           ByRef stsR As cspCalculateStructure.clsCalculateStructure.snTotalSubRecord, _
+                           ByRef stsR As ixdeRelStructure.clsCalculateStructure.snTotalSubRecord, _
                            ByRef Gasan As String, _
                            ByRef bonPercent As Double, _
                            Optional ByRef mCode As Integer = 0, _
@@ -278,7 +278,7 @@ Partial Public Class clsCalculate
     ''' Adds each category sub-record of osntR onto sntR. Record-level totals and codes move only
     ''' when the trimmed Weibgu is "2".
     ''' </summary>
-    Private Sub sntSubRecordMerge(Weibgu As String, ByRef sntR As cspCalculateStructure.clsCalculateStructure.snTotalRecord, osntR As cspCalculateStructure.clsCalculateStructure.snTotalRecord)
+    Private Sub sntSubRecordMerge(Weibgu As String, ByRef sntR As ixdeRelStructure.clsCalculateStructure.snTotalRecord, osntR As ixdeRelStructure.clsCalculateStructure.snTotalRecord)
         sntSubRecordJoinII(sntR.Jin, osntR.Jin)
         sntSubRecordJoinII(sntR.Ib1, osntR.Ib1)
         sntSubRecordJoinII(sntR.Ib2, osntR.Ib2)
@@ -362,7 +362,7 @@ Partial Public Class clsCalculate
     ''' <summary>
     ''' Adds seven amounts field by field, and the other fields of stsR keep their value.
     ''' </summary>
-    Private Sub sntSubRecordJoinII(ByRef stsR As cspCalculateStructure.clsCalculateStructure.snTotalSubRecord, ostsR As cspCalculateStructure.clsCalculateStructure.snTotalSubRecord)
+    Private Sub sntSubRecordJoinII(ByRef stsR As ixdeRelStructure.clsCalculateStructure.snTotalSubRecord, ostsR As ixdeRelStructure.clsCalculateStructure.snTotalSubRecord)
         stsR.bonKumak = stsR.bonKumak + ostsR.bonKumak
         stsR.chungKumak = stsR.chungKumak + ostsR.chungKumak
         stsR.allKumak = stsR.allKumak + ostsR.allKumak
@@ -374,7 +374,7 @@ Partial Public Class clsCalculate
     ''' <summary>
     ''' Same sum as sntSubRecordJoinII, but from separate values.
     ''' </summary>
-    Private Sub sntSubRecordJoin(ByRef stsR As cspCalculateStructure.clsCalculateStructure.snTotalSubRecord, bonKumak As Double, chungKumak As Double, allKumak As Double, bigupKumak As Double, selectKumak As Double, Kumak1 As Double, Kumak2 As Double)
+    Private Sub sntSubRecordJoin(ByRef stsR As ixdeRelStructure.clsCalculateStructure.snTotalSubRecord, bonKumak As Double, chungKumak As Double, allKumak As Double, bigupKumak As Double, selectKumak As Double, Kumak1 As Double, Kumak2 As Double)
         stsR.bonKumak = stsR.bonKumak + bonKumak
         stsR.chungKumak = stsR.chungKumak + chungKumak
         stsR.allKumak = stsR.allKumak + allKumak

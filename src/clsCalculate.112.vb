@@ -1,4 +1,4 @@
-Imports cspModCommon
+Imports pelnodexModCommon
 
 Partial Public Class clsCalculate
     ''' <summary>
@@ -6,7 +6,7 @@ Partial Public Class clsCalculate
     ''' the rule, and the other arguments refine the rate. Most rates go through kumakBonCalculate
     ''' with Gu. Some branches round Kumak directly or return it whole.
     ''' </summary>
-    Private Function codeBonCalculateOne(ByVal kbysR As cspCalculateStructure.clsCalculateStructure.kibonRecord, ByVal Kumak As Double, ByVal Gu As String, ByVal Gasan As String,
+    Private Function codeBonCalculateOne(ByVal kbysR As ixdeRelStructure.clsCalculateStructure.kibonRecord, ByVal Kumak As Double, ByVal Gu As String, ByVal Gasan As String,
                                          ByVal hCode As String, ByVal mCode As String, ByVal ohCode As String, ByVal omCode As String, ByVal Weibgu As String, ByVal Yuhyung As String,
                                          ByVal swNai As Integer, ByVal medGubun As String, ByVal ibIndex As String, ByVal Wecode As String,
                                          ByVal bonPercent As Double, ByVal ctPercent As Double,

@@ -1,8 +1,8 @@
 Option Strict Off
 Option Explicit On
 
-Imports cspCalculateStructure.clsCalculateStructure
-Imports cspModCommon
+Imports ixdeRelStructure.clsCalculateStructure
+Imports pelnodexModCommon
 Imports MySql.Data.MySqlClient
 Partial Public Class clsCalculate
 

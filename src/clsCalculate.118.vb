@@ -1,8 +1,8 @@
 Option Strict Off
 Option Explicit On
 
-Imports cspModCommon.modCommon
-Imports cspCalculateStructure.clsCalculateStructure
+Imports pelnodexModCommon.modCommon
+Imports ixdeRelStructure.clsCalculateStructure
 Imports MySql.Data.MySqlClient
 
 Partial Public Class clsCalculate

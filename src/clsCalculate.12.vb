@@ -1,13 +1,13 @@
 Option Strict Off
 Option Explicit On
 
-Imports cspCalculateStructure.clsCalculateStructure
+Imports ixdeRelStructure.clsCalculateStructure
 Imports System.Math
 Imports MySql.Data.MySqlClient
-Imports cspModels.cspModels.cspCommon.CodeName
+Imports pelnodexModels.pelnodexModels.cspCommon.CodeName
 Imports System.Windows.Forms
-Imports cspModels.cspModels
-Imports cspModCommon
+Imports pelnodexModels.pelnodexModels
+Imports pelnodexModCommon
 
 Partial Public Class clsCalculate
     Public Function ittReadFromRs(tdR As DataRow, Jumin As String, Suname As String, Optional Ymd As String = "", Optional checkTrue As Boolean = False) As ittRecord

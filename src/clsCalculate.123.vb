@@ -3,9 +3,9 @@ Option Explicit On
 
 Imports System.Data.OleDb
 Imports System.Data.SqlClient
-Imports cspCalculateStructure.clsCalculateStructure
-Imports cspModCommon
-Imports cspModels
+Imports ixdeRelStructure.clsCalculateStructure
+Imports pelnodexModCommon
+Imports pelnodexModels
 
 Partial Public Class clsCalculate
 

@@ -168,9 +168,11 @@ Partial Public Class clsCalculate
     ''' Turns Nothing into "" before escaping. The result is only valid inside a single-quoted SQL
     ''' literal.
     ''' </summary>
+#If False Then ' the same sqlEscape stands in clsCalculate.13.vb
     Private Shared Function sqlEscape(ByVal value As String) As String
         Return MySqlHelper.EscapeString(If(value, ""))
     End Function
+#End If
 
     ''' <summary>
     ''' whereString goes into the SQL as given, without escaping, so callers must pass finished SQL.

@@ -1,12 +1,12 @@
-Imports cspRefInterface.clsREF
-Imports cspCalculateStructure.clsCalculateStructure
+Imports pelnodexRefInterface.clsREF
+Imports ixdeRelStructure.clsCalculateStructure
 Imports System.Windows.Forms
 Imports MySql.Data.MySqlClient
-Imports cspModCommon.modCommon
-Imports cspModels.cspModels
-Imports cspCalculate.clsCalculate
-Imports cspCalculate.clsKibon
-Imports cspCalculate.clsYSCode
+Imports pelnodexModCommon.modCommon
+Imports pelnodexModels.pelnodexModels
+Imports ixdeRel.clsCalculate
+Imports ixdeRel.clsKibon
+Imports ixdeRel.clsYSCode
 
 Imports System.Runtime.CompilerServices
 

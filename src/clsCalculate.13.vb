@@ -1,10 +1,10 @@
-Imports cspRefInterface
+Imports pelnodexRefInterface
 Imports MySql.Data.MySqlClient
-Imports cspCalculateStructure.clsCalculateStructure
-Imports cspVarSetup.modVarSetupFunc
-Imports cspModCommon.modCommon
+Imports ixdeRelStructure.clsCalculateStructure
+Imports pelnodexVarSetup.modVarSetupFunc
+Imports pelnodexModCommon.modCommon
 Imports System.Windows.Forms
-Imports cspModels.mdYeyakConfirm
+Imports pelnodexModels.mdYeyakConfirm
 Partial Public Class clsCalculate
     Public Function ibwonReadFromChart(ByRef itR As ittRecord, ByRef itAuto As Double, ByRef chAuto As Double, ByRef Chart As String, ByRef Ibymd As String, ByRef Yuhyung As String, Optional ByRef Jumin As String = "", Optional ByRef Suname As String = "", Optional ByVal Kwamok As String = "", Optional ByVal itJabo As String = "", Optional ByVal itVCode As String = "", Optional ByVal Sanghae As String = "") As Boolean
         Dim mySQL As String = "", i As Integer
@@ -533,7 +533,7 @@ Partial Public Class clsCalculate
     ''' There is no Try here, so database errors reach the caller. When several rows match, only the
     ''' first is read.
     ''' </summary>
-    Public Function itReadFromChart(ByRef titR As cspCalculateStructure.clsCalculateStructure.itRecord, ByVal Chart As String, ByVal Ibymd As String) As Boolean
+    Public Function itReadFromChart(ByRef titR As ixdeRelStructure.clsCalculateStructure.itRecord, ByVal Chart As String, ByVal Ibymd As String) As Boolean
         Dim mySQL As String = "", tDt As DataTable
         mySQL = ""
         ' The decrypted number is added as an extra column, itjumin, next to the stored it_jumin.

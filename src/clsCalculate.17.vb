@@ -3,12 +3,12 @@ Option Explicit On
 
 Imports VB = Microsoft.VisualBasic
 Imports MySql.Data.MySqlClient
-Imports cspCalculateStructure.clsCalculateStructure
-Imports cspModCommon.clsCommonApp
-Imports cspModels.Models
-Imports cspRefInterface.iBaseRefFactory
+Imports ixdeRelStructure.clsCalculateStructure
+Imports pelnodexModCommon.clsCommonApp
+Imports pelnodexModels.Models
+Imports pelnodexRefInterface.iBaseRefFactory
 Imports System.Windows.Forms
-Imports cspModCommon.clsCalcModule
+Imports pelnodexModCommon.clsCalcModule
 
 Partial Public Class clsCalculate
 
@@ -16,7 +16,7 @@ Partial Public Class clsCalculate
     ''' Fills only the fields of the category named by fsGubun (case-insensitive) from one row; an
     ''' unknown category returns hinfoR unchanged.
     ''' </summary>
-    Private Function hinfoReadFromDr(dR As DataRow, hinfoR As cspCalculateStructure.clsCalculateStructure.hospitalInfoDateRecord, fsGubun As String) As cspCalculateStructure.clsCalculateStructure.hospitalInfoDateRecord
+    Private Function hinfoReadFromDr(dR As DataRow, hinfoR As ixdeRelStructure.clsCalculateStructure.hospitalInfoDateRecord, fsGubun As String) As ixdeRelStructure.clsCalculateStructure.hospitalInfoDateRecord
 
         Dim Saup = Trim(dR("fs_saup") & "")
         Dim Ymd = Trim(dR("fs_ymd") & "")
@@ -215,12 +215,12 @@ Partial Public Class clsCalculate
             DT.Dispose()
             DT = Nothing
 
-            hinfoR.is요양정신병원 = cspModCommon.clsCalcModule.get요양정신병원(Saup)
+            hinfoR.is요양정신병원 = pelnodexModCommon.clsCalcModule.get요양정신병원(Saup)
             hospitalInfoReadDS = hinfoR
         Catch ex As Exception
             ' On any failure the error is logged and the record filled so far is returned, so
             ' callers cannot tell a partial read from a complete one.
-            Call cspModCommon.modCommon.ErrLog2(ex.Message, True)
+            Call pelnodexModCommon.modCommon.ErrLog2(ex.Message, True)
             hospitalInfoReadDS = hinfoR
         End Try
 
@@ -231,7 +231,7 @@ Partial Public Class clsCalculate
     ''' true.
     ''' </summary>
     Function getHosClass(Saup As String, ByRef kbysR As kibonRecord) As Boolean
-        If cspModCommon.clsCalcModule.get요양정신병원(Saup) = True Then
+        If pelnodexModCommon.clsCalcModule.get요양정신병원(Saup) = True Then
             kbysR.KiYs(114) = kbysR.KiYs(282)
             getHosClass = True
         Else

@@ -1,10 +1,10 @@
 Option Strict Off
 Option Explicit On
-Imports cspModCommon.modCommon 'WSREC 쓰려고
-Imports cspModels 'Bar 소분류
+Imports pelnodexModCommon.modCommon 'WSREC 쓰려고
+Imports pelnodexModels 'Bar 소분류
 
 Partial Public Class clsCalculate
-    Inherits cspCalculateStructure.clsCalculateStructure
+    Inherits ixdeRelStructure.clsCalculateStructure
 
     '/// <summary>   수가코드 한건을 읽어오기                                       </summary>
     '/// <remarks>   </remarks>

@@ -1,9 +1,9 @@
 Imports System.Data.OleDb
 Imports MySql.Data.MySqlClient
-Imports cspCalculateStructure.clsCalculateStructure
-Imports cspModCommon.modCommon
-Imports cspModCommon.clsCalcModule
-Imports cspVarSetup.clsVarSetupModule
+Imports ixdeRelStructure.clsCalculateStructure
+Imports pelnodexModCommon.modCommon
+Imports pelnodexModCommon.clsCalcModule
+Imports pelnodexVarSetup.clsVarSetupModule
 
 Partial Public Class clsCalculate
     Public Function kibonRead(ByVal Saup As String, ByVal Ymd As String, ByVal Yuhyung As String,

@@ -3,10 +3,10 @@ Option Explicit On
 
 Imports System.Data.SqlClient
 Imports System.Windows.Forms
-Imports cspCalculateStructure.clsStructure
-Imports cspModCommon.modCommon
-Imports cspVarSetup.clsVarSetup
-Imports cspCalculateStructure.clsCalculateStructure
+Imports ixdeRelStructure.clsStructure
+Imports pelnodexModCommon.modCommon
+Imports pelnodexVarSetup.clsVarSetup
+Imports ixdeRelStructure.clsCalculateStructure
 
 Partial Public Class clsCalculate
 

@@ -1,11 +1,11 @@
 Option Strict Off
 Option Explicit On
 
-Imports cspCalculateStructure.clsCalculateStructure
-Imports cspModCommon.ModCommon
-Imports cspVarSetup.clsVarSetup
-Imports cspRefInterface.clsRefInterface
-Imports cspModels.clsModels
+Imports ixdeRelStructure.clsCalculateStructure
+Imports pelnodexModCommon.ModCommon
+Imports pelnodexVarSetup.clsVarSetup
+Imports pelnodexRefInterface.clsRefInterface
+Imports pelnodexModels.clsModels
 
 Partial Public Class clsCalculate
 

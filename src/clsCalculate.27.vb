@@ -1,4 +1,4 @@
-Imports cspModCommon.modCommon
+Imports pelnodexModCommon.modCommon
 
 Partial Public Class clsCalculate
 
@@ -7,7 +7,7 @@ Partial Public Class clsCalculate
     ''' table, or DataRow.Item throws ArgumentException. The query that fills the row has to select
     ''' all of them.
     ''' </summary>
-    Public Function jyReadFromRsH(ByVal dR As DataRow) As cspCalculateStructure.clsCalculateStructure.jyRecord
+    Public Function jyReadFromRsH(ByVal dR As DataRow) As ixdeRelStructure.clsCalculateStructure.jyRecord
         ' With works on the function's own return variable, so the record is filled in place and
         ' returned when the function ends.
         With jyReadFromRsH

@@ -1,6 +1,6 @@
-Imports cspCalculateStructure.clsCalculateStructure
-Imports cspModCommon.modCommon
-Imports cspModels.Cs2002
+Imports ixdeRelStructure.clsCalculateStructure
+Imports pelnodexModCommon.modCommon
+Imports pelnodexModels.Cs2002
 
 Partial Public Class clsCalculate
     Public Sub SpecialEx(ByRef SpecialCode As String, ByRef Yuhyung As String, Optional ByRef Sw3 As String = "", Optional ByRef Sw6 As String = "", Optional ByRef Sw7 As String = "", Optional ByRef Ymd As String = "")
@@ -88,7 +88,7 @@ Partial Public Class clsCalculate
 
         Catch ex As Exception
             Dim nex As New Exception("에러내용 : " & ex.StackTrace & vbNewLine & "쿼리 : " & Sql)
-            Ref.CspLogs.LoggingErrorAsync(nex)
+            Ref.PelnodexLogs.LoggingErrorAsync(nex)
         End Try
     End Sub
 
@@ -141,7 +141,7 @@ Partial Public Class clsCalculate
             End If
         Catch ex As Exception
             Dim nex As New Exception("에러내용 : " & ex.StackTrace & vbNewLine & "쿼리 : " & Sql)
-            Ref.CspLogs.LoggingErrorAsync(nex)
+            Ref.PelnodexLogs.LoggingErrorAsync(nex)
             Return "N"
         End Try
     End Function
@@ -234,7 +234,7 @@ Partial Public Class clsCalculate
             Return If(bhT Is Nothing, "0", bhT.Jongbl)
         Catch ex As Exception
             Dim nex As New Exception("에러내용 : " & ex.StackTrace & vbNewLine & "쿼리 : " & Sql)
-            Ref.CspLogs.LoggingErrorAsync(nex)
+            Ref.PelnodexLogs.LoggingErrorAsync(nex)
             Return "0"
         End Try
     End Function

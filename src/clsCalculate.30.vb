@@ -1,6 +1,6 @@
 Imports System.Data.SqlClient
-Imports cspCalculateStructure.clsCalculateStructure
-Imports cspModCommon
+Imports ixdeRelStructure.clsCalculateStructure
+Imports pelnodexModCommon
 
 
 Partial Public Class clsCalculate

@@ -1,9 +1,9 @@
-Imports cspCalculateStructure.clsCalculateStructure
-Imports cspModCommon.modCommon
+Imports ixdeRelStructure.clsCalculateStructure
+Imports pelnodexModCommon.modCommon
 Imports MySql.Data.MySqlClient
-Imports cspModels.ServerModels
-Imports cspModels.cspModels
-Imports cspModels
+Imports pelnodexModels.ServerModels
+Imports pelnodexModels.pelnodexModels
+Imports pelnodexModels
 
 Partial Public Class clsCalculate
 

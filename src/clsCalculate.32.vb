@@ -1,6 +1,6 @@
 Imports MySql.Data.MySqlClient
-Imports cspCalculateStructure.clsCalculateStructure
-Imports cspModCommon.modCommon
+Imports ixdeRelStructure.clsCalculateStructure
+Imports pelnodexModCommon.modCommon
 Partial Public Class clsCalculate
 
 

@@ -2,8 +2,8 @@ Option Strict Off
 Option Explicit On
 
 Imports System.Data.SqlClient
-Imports cspCalculateStructure.clsCalculateStructure
-Imports cspModCommon
+Imports ixdeRelStructure.clsCalculateStructure
+Imports pelnodexModCommon
 Imports System.Data.OleDb
 Imports Microsoft.VisualBasic
 Imports System.Math

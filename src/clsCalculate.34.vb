@@ -1,7 +1,7 @@
 Option Strict Off
 Option Explicit On
-Imports cspModCommon.modCommon
-Imports cspCalculateStructure.clsCalculateStructure
+Imports pelnodexModCommon.modCommon
+Imports ixdeRelStructure.clsCalculateStructure
 
 
 Partial Public Class clsCalculate

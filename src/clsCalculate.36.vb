@@ -1,10 +1,10 @@
 Option Strict Off
 Option Explicit On
 
-Imports cspCalculateStructure.clsCalculateStructure
-Imports cspVarSetup.clsVarSetup
-Imports cspModCommon.modCommon
-Imports cspModels.clsModels
+Imports ixdeRelStructure.clsCalculateStructure
+Imports pelnodexVarSetup.clsVarSetup
+Imports pelnodexModCommon.modCommon
+Imports pelnodexModels.clsModels
 
 Partial Public Class clsCalculate
 

@@ -1,11 +1,11 @@
 Option Strict Off
 Option Explicit On
 
-Imports cspModCommon.modCommon
-Imports cspCalculateStructure.clsCalculateStructure
+Imports pelnodexModCommon.modCommon
+Imports ixdeRelStructure.clsCalculateStructure
 Imports System.Data.SqlClient
-Imports cspModels.models
-Imports cspModels.tableModels
+Imports pelnodexModels.models
+Imports pelnodexModels.tableModels
 
 Partial Public Class clsCalculate
     ''' <summary>

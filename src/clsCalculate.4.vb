@@ -1,10 +1,10 @@
 Option Explicit On
 
-Imports cspCalculateStructure.clsCalculateStructure
-Imports cspModCommon.modCommon
-Imports cspCalculate.modCalculate
-Imports cspModCommon
-Imports cspModels.Cs2002
+Imports ixdeRelStructure.clsCalculateStructure
+Imports pelnodexModCommon.modCommon
+Imports ixdeRel.modCalculate
+Imports pelnodexModCommon
+Imports pelnodexModels.Cs2002
 Imports MySql.Data.MySqlClient
 Imports System.Data.OleDb
 
@@ -76,7 +76,7 @@ Partial Public Class clsCalculate
         Catch ex As Exception
             ex = New Exception("에러내용 : " & ex.StackTrace & vbCrLf & "쿼리 : " & sSql)
 
-            Ref.CspLogs.LoggingErrorAsync(ex)
+            Ref.PelnodexLogs.LoggingErrorAsync(ex)
 
             Return 0
 
@@ -121,7 +121,7 @@ Partial Public Class clsCalculate
         Catch ex As Exception
             ex = New Exception("에러내용 : " & ex.StackTrace & vbCrLf & "쿼리 : " & strSql)
 
-            Ref.CspLogs.LoggingErrorAsync(ex)
+            Ref.PelnodexLogs.LoggingErrorAsync(ex)
             Return False
 
         End Try
@@ -166,7 +166,7 @@ Partial Public Class clsCalculate
         Catch ex As Exception
             ex = New Exception("에러내용 : " & ex.StackTrace & vbCrLf & "쿼리 : " & strSql)
 
-            Ref.CspLogs.LoggingErrorAsync(ex)
+            Ref.PelnodexLogs.LoggingErrorAsync(ex)
 
         End Try
     End Sub
@@ -230,7 +230,7 @@ Partial Public Class clsCalculate
         Catch ex As Exception
             ex = New Exception("에러내용 : " & ex.StackTrace & vbCrLf & "쿼리 : " & sSql)
 
-            Ref.CspLogs.LoggingErrorAsync(ex)
+            Ref.PelnodexLogs.LoggingErrorAsync(ex)
 
             ichOtherSeek = ""
         End Try

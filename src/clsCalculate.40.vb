@@ -1,8 +1,8 @@
 Option Strict Off
 Option Explicit On
 
-Imports cspModCommon.modCommon
-Imports cspCalculateStructure.clsCalculateStructure
+Imports pelnodexModCommon.modCommon
+Imports ixdeRelStructure.clsCalculateStructure
 Partial Public Class clsCalculate
     ''' <summary>
     ''' Adds at most one ward charge item to adR.jyR per call. It also updates the day counters and

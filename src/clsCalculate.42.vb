@@ -1,7 +1,7 @@
 Imports System.Data.SqlClient
 Imports MySql.Data.MySqlClient
-Imports cspCalculateStructure.clsCalculateStructure
-Imports cspModCommon.modCommon
+Imports ixdeRelStructure.clsCalculateStructure
+Imports pelnodexModCommon.modCommon
 
 Partial Public Class clsCalculate
 

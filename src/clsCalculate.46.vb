@@ -1,7 +1,7 @@
 Imports System.Data.OleDb
 Imports MySql.Data.MySqlClient
-Imports cspCalculateStructure.clsCalculateStructure
-Imports cspModCommon
+Imports ixdeRelStructure.clsCalculateStructure
+Imports pelnodexModCommon
 
 Partial Public Class clsCalculate
 

@@ -1,7 +1,7 @@
-Imports cspCalculateStructure.clsCalculateStructure
-Imports cspModCommon.modCommon
+Imports ixdeRelStructure.clsCalculateStructure
+Imports pelnodexModCommon.modCommon
 Imports MySql.Data.MySqlClient
-Imports cspCalculateStructure
+Imports ixdeRelStructure
 Partial Public Class clsCalculate
 	
 	''' <summary>

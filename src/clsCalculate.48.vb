@@ -1,7 +1,7 @@
 Option Strict Off
 Option Explicit On
 
-Imports cspCalculateStructure.clsCalculateStructure
+Imports ixdeRelStructure.clsCalculateStructure
 Imports Microsoft.VisualBasic.FileIO
 
 Partial Public Class clsCalculate

@@ -1,16 +1,16 @@
 Option Strict Off
 Option Explicit On
 
-Imports cspCalculateStructure.clsCalculateStructure
-Imports cspModCommon.modCommon
+Imports ixdeRelStructure.clsCalculateStructure
+Imports pelnodexModCommon.modCommon
 Imports agra = Microsoft.VisualBasic.Strings
 Imports ado = MySql.Data.MySqlClient
-Imports cpm = cspModCommon.modCommon
-Imports cvs = cspVarSetup.VarSetupModule
+Imports cpm = pelnodexModCommon.modCommon
+Imports cvs = pelnodexVarSetup.VarSetupModule
 Imports fs = System.IO.File
-Imports cpmod = cspModels.modules
+Imports cpmod = pelnodexModels.modules
 Imports sw = System.IO.StreamWriter
-Imports cpr = cspRefInterface.clsCommonReference
+Imports cpr = pelnodexRefInterface.clsCommonReference
 Imports ERR = Microsoft.VisualBasic.ErrObject
 Partial Public Class clsCalculate
     ''' <summary>

@@ -1,11 +1,11 @@
-Imports cspModCommon.clsCalcModule
-Imports cspVarSetup.ModuleFunc
-Imports cspVarSetup.ModuleVariables
-Imports cspModCommon.clsCommon
-Imports cspModCommon.clsString
-Imports cspModCommon.clsRuleResult
-Imports cspCalculate.clsCalcFunc
-Imports cspCalculateStructure
+Imports pelnodexModCommon.clsCalcModule
+Imports pelnodexVarSetup.ModuleFunc
+Imports pelnodexVarSetup.ModuleVariables
+Imports pelnodexModCommon.clsCommon
+Imports pelnodexModCommon.clsString
+Imports pelnodexModCommon.clsRuleResult
+Imports ixdeRel.clsCalcFunc
+Imports ixdeRelStructure
 Imports System.Data.SqlClient
 Imports MySql.Data.MySqlClient
 
@@ -92,7 +92,7 @@ Partial Public Class clsCalculate
             ' yyyymmdd strings compare in date order; from 20250801 the AB3 code follows
             ' getMaxBsGubun, and before that it is always AB3S0.
             If Trim(adR.jrR.Ymd) >= "20250801" Then
-                Select Case Trim(cspModCommon.clsCalcModule.getMaxBsGubun(adR.jrR.Ymd))
+                Select Case Trim(pelnodexModCommon.clsCalcModule.getMaxBsGubun(adR.jrR.Ymd))
                     Case "2"
                         LDRG = "AB3S0"
                     Case "3"

@@ -1,14 +1,14 @@
-Imports cspModCommon
+Imports pelnodexModCommon
 Imports MySql.Data.MySqlClient
 
 Partial Public Class clsCalculate
 
-    Public Sub LDRGAddedCode(ByRef adR As cspCalculateStructure.clsCalculateStructure.calculateDateRecord, ByRef ysCode As String, Optional ByVal tHanbang As Boolean = False)
+    Public Sub LDRGAddedCode(ByRef adR As ixdeRelStructure.clsCalculateStructure.calculateDateRecord, ByRef ysCode As String, Optional ByVal tHanbang As Boolean = False)
 
-        Dim newJy As cspCalculateStructure.clsCalculateStructure.jyRecord
+        Dim newJy As ixdeRelStructure.clsCalculateStructure.jyRecord
 
         Dim dynamicIndex As Integer
-        newJy = New cspCalculateStructure.clsCalculateStructure.jyRecord
+        newJy = New ixdeRelStructure.clsCalculateStructure.jyRecord
 
         If tHanbang = True Then
 
@@ -31,8 +31,8 @@ Partial Public Class clsCalculate
 
 
     End Sub
-    Public Sub foodAutoAdd(ByRef adR As cspCalculateStructure.clsCalculateStructure.calculateDateRecord, _
-                          ByVal itR As cspCalculateStructure.clsCalculateStructure.ittRecord, _
+    Public Sub foodAutoAdd(ByRef adR As ixdeRelStructure.clsCalculateStructure.calculateDateRecord, _
+                          ByVal itR As ixdeRelStructure.clsCalculateStructure.ittRecord, _
                           ByRef Jongbl As String, ByRef Chungymd As String, Optional ByRef onGumsaek As Boolean = False, _
                           Optional ByVal tHanbang As Boolean = False, Optional ByVal otherIndex As String = "")
 

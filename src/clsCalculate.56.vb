@@ -2,13 +2,13 @@ Option Explicit On
 
 
 Imports System.Math
-Imports cspCalculate.clsCalculateSub
-Imports cspCalculateStructure.clsCalculateStructure
-Imports cspModCommon.DataModule
-Imports cspModCommon.modCommon
-Imports cspModels.modelMain
-Imports cspRefInterface.imodCalculationLog
-Imports cspVarSetup
+Imports ixdeRel.clsCalculateSub
+Imports ixdeRelStructure.clsCalculateStructure
+Imports pelnodexModCommon.DataModule
+Imports pelnodexModCommon.modCommon
+Imports pelnodexModels.modelMain
+Imports pelnodexRefInterface.imodCalculationLog
+Imports pelnodexVarSetup
 Imports MySql.Data.MySqlClient
 
 Partial Public Class clsCalculate

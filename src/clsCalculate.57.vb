@@ -1,18 +1,18 @@
 Option Strict Off
 Option Explicit On
 
-Imports cspCalculateStructure.clsCalculateStructure
-Imports cspCalculateStructure.clsCalculateCommonStructure
-Imports cspCalculateStructure.clsCalculateReceCdStructure
-Imports cspCalculateStructure.clsCalculateMasterStructure
-Imports cspCalculateStructure.clsCalculateErrorStructure
-Imports cspCalculateStructure.clsCalculateVariousStructure
-Imports cspCalculateStructure.clsCalculateItemStructure
+Imports ixdeRelStructure.clsCalculateStructure
+Imports ixdeRelStructure.clsCalculateCommonStructure
+Imports ixdeRelStructure.clsCalculateReceCdStructure
+Imports ixdeRelStructure.clsCalculateMasterStructure
+Imports ixdeRelStructure.clsCalculateErrorStructure
+Imports ixdeRelStructure.clsCalculateVariousStructure
+Imports ixdeRelStructure.clsCalculateItemStructure
 
-Imports cspModCommon.modCommon
-Imports cspModCommon.modReceMessage
-Imports cspModCommon.modSysParam
-Imports cspModCommon.modValidate
+Imports pelnodexModCommon.modCommon
+Imports pelnodexModCommon.modReceMessage
+Imports pelnodexModCommon.modSysParam
+Imports pelnodexModCommon.modValidate
 Imports System.Windows.Forms
 
 Partial Public Class clsCalculate

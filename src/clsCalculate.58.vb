@@ -1,6 +1,6 @@
 Imports System.Math
-Imports cspModCommon.modCommon
-Imports cspCalculateStructure
+Imports pelnodexModCommon.modCommon
+Imports ixdeRelStructure
 
 Partial Public Class clsCalculate
     ''' <summary>

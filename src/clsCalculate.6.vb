@@ -1,9 +1,9 @@
 Imports System.Data.OleDb
 Imports System.Math
-Imports cspCalculateStructure.clsCalculateStructure
-Imports cspModCommon.modCommon
-Imports cspModCommon.clsCalcModule
-Imports cspModels.clsModels
+Imports ixdeRelStructure.clsCalculateStructure
+Imports pelnodexModCommon.modCommon
+Imports pelnodexModCommon.clsCalcModule
+Imports pelnodexModels.clsModels
 
 Partial Public Class clsCalculate
 

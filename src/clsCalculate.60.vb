@@ -1,10 +1,10 @@
 Option Strict Off
 Option Explicit On
 
-Imports cspCalculateStructure.clsCalculateStructure
-Imports cspModCommon.modCommon
-Imports cspModels
-Imports cspRefInterface
+Imports ixdeRelStructure.clsCalculateStructure
+Imports pelnodexModCommon.modCommon
+Imports pelnodexModels
+Imports pelnodexRefInterface
 
 Imports MySql.Data
 
@@ -15,7 +15,7 @@ Partial Public Class clsCalculate
     ''' surcharges, and appends it to adR.jyR. A second fee item may follow. When no branch or Case
     ''' matches, ysgi stays empty and ysAdd still runs.
     ''' </summary>
-    Public Sub autoJojeAdd(ByRef adR As cspCalculateStructure.clsCalculateStructure.calculateDateRecord, ByRef Jaboyn As String, ByVal imMedDay As Integer, Optional ByRef npTewonYak As Boolean = False, Optional ByVal checkTrue As Boolean = False)
+    Public Sub autoJojeAdd(ByRef adR As ixdeRelStructure.clsCalculateStructure.calculateDateRecord, ByRef Jaboyn As String, ByVal imMedDay As Integer, Optional ByRef npTewonYak As Boolean = False, Optional ByVal checkTrue As Boolean = False)
 
         Dim ysgi As String = ""
         Dim Ys As String = ""
@@ -23,7 +23,7 @@ Partial Public Class clsCalculate
         Dim JungJandairyang As Double = 0
         Dim im_jeong_ja As Double = 0
         Dim iSeungin As Boolean
-        Dim jyR As cspCalculateStructure.clsCalculateStructure.jyRecord
+        Dim jyR As ixdeRelStructure.clsCalculateStructure.jyRecord
         Dim jyCnt As Integer
         Dim tempJyI As Integer
 

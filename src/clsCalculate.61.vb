@@ -1,12 +1,12 @@
 Option Strict Off
 Option Explicit On
 
-Imports cspCalculateStructure.clsCalculateStructure
-Imports cspModCommon.modCommon
+Imports ixdeRelStructure.clsCalculateStructure
+Imports pelnodexModCommon.modCommon
 Imports System.Data.SqlClient
 Imports MySql.Data.MySqlClient
-Imports cspCalculate.modCalculate
-Imports cspCalculate.MeasureEstimateAddH
+Imports ixdeRel.modCalculate
+Imports ixdeRel.MeasureEstimateAddH
 
 Partial Public Class clsCalculate
 

@@ -1,7 +1,7 @@
 Option Strict Off
 Option Explicit On
 
-Imports cspCalculateStructure.clsCalculateStructure
+Imports ixdeRelStructure.clsCalculateStructure
 
 Partial Public Class clsCalculate
     Sub autoIbwonJojeAddH(ByRef adR As calculateDateRecord, ByRef Jaboyn As String) '입원초기,입원중기(중간),입원말기

@@ -1,11 +1,11 @@
 Option Strict Off
 Option Explicit On
 
-Imports cspCalculateStructure.clsCalculateStructure
-Imports cspModCommon.modCommon
-Imports cspVarSetup.clsVarSetup
-Imports cspModels.clsModels
-Imports cspRefInterface.ICommonInterface
+Imports ixdeRelStructure.clsCalculateStructure
+Imports pelnodexModCommon.modCommon
+Imports pelnodexVarSetup.clsVarSetup
+Imports pelnodexModels.clsModels
+Imports pelnodexRefInterface.ICommonInterface
 
 Partial Public Class clsCalculate
 

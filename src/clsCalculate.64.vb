@@ -1,9 +1,9 @@
 Option Strict Off
 Option Explicit On
-Imports cspCalculateStructure.clsCalculateStructure
-Imports cspVarSetup.clsVarSetup
-Imports cspModCommon.modCommon
-Imports cspModels.Models
+Imports ixdeRelStructure.clsCalculateStructure
+Imports pelnodexVarSetup.clsVarSetup
+Imports pelnodexModCommon.modCommon
+Imports pelnodexModels.Models
 
 Partial Public Class clsCalculate
 

@@ -1,8 +1,8 @@
 Option Strict Off
 Option Explicit On
 
-Imports cspCalculateStructure
-Imports cspModCommon
+Imports ixdeRelStructure
+Imports pelnodexModCommon
 
 Partial Public Class clsCalculate
 

@@ -2,9 +2,9 @@ Option Strict Off
 Option Explicit On
 
 Imports MySql.Data.MySqlClient
-Imports cspModCommon.modCommon
-Imports cspModels
-Imports cspVarSetup.VarSetup
+Imports pelnodexModCommon.modCommon
+Imports pelnodexModels
+Imports pelnodexVarSetup.VarSetup
 
 Partial Public Class clsCalculate
 
@@ -12,7 +12,7 @@ Partial Public Class clsCalculate
     ''' Overwrites jyR.Danga with the converted price and returns it. jyR.drgDanga is written only
     ''' when isCheck is set and tKumak1 is positive.
     ''' </summary>
-    Public Function jumsudangDangaCalculate(ByRef jyR As cspCalculateStructure.clsCalculateStructure.jyRecord, ByVal Ymd As String, _
+    Public Function jumsudangDangaCalculate(ByRef jyR As ixdeRelStructure.clsCalculateStructure.jyRecord, ByVal Ymd As String, _
                                             ByVal base114 As Double, ByVal base251 As Double, _
                                             Optional ByVal Sw1 As String = "", Optional ByVal isCheck As Boolean = False) As Double
 

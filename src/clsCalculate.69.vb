@@ -1,9 +1,9 @@
 Option Strict Off
 Option Explicit On
 
-Imports cspCalculateStructure.clsCalculateStructure
-Imports cspModCommon.modCommon
-Imports cspModCommon.clsCalcModule
+Imports ixdeRelStructure.clsCalculateStructure
+Imports pelnodexModCommon.modCommon
+Imports pelnodexModCommon.clsCalcModule
 
 Partial Public Class clsCalculate
 

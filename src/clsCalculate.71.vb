@@ -3,19 +3,19 @@ Option Explicit On
 
 Imports System.Data.SqlClient
 Imports System.Windows.Forms
-Imports cspCalculateStructure.clsCalculateStructure
-Imports cspCalculateStructure.clsCalculateStructure.jkType
-Imports cspCalculateStructure.clsCalculateStructure.noType
-Imports cspCalculateStructure.clsCalculateStructure.levelRecord
-Imports cspCalculateStructure.clsCalculateStructure.isusType
-Imports cspCalculateStructure.clsCalculateStructure.buType
-Imports cspCalculateStructure.clsCalculateStructure.kbysType
-Imports cspCalculateStructure.clsCalculateStructure.jrType
-Imports cspCalculateStructure.clsCalculateStructure.ptsType
-Imports cspCalculateStructure.clsCalculateStructure.sgjkType
-Imports cspCalculateStructure.clsCalculateStructure.swjkType
-Imports cspCalculateStructure.clsCalculateStructure.jaType
-Imports cspModCommon.modCommon
+Imports ixdeRelStructure.clsCalculateStructure
+Imports ixdeRelStructure.clsCalculateStructure.jkType
+Imports ixdeRelStructure.clsCalculateStructure.noType
+Imports ixdeRelStructure.clsCalculateStructure.levelRecord
+Imports ixdeRelStructure.clsCalculateStructure.isusType
+Imports ixdeRelStructure.clsCalculateStructure.buType
+Imports ixdeRelStructure.clsCalculateStructure.kbysType
+Imports ixdeRelStructure.clsCalculateStructure.jrType
+Imports ixdeRelStructure.clsCalculateStructure.ptsType
+Imports ixdeRelStructure.clsCalculateStructure.sgjkType
+Imports ixdeRelStructure.clsCalculateStructure.swjkType
+Imports ixdeRelStructure.clsCalculateStructure.jaType
+Imports pelnodexModCommon.modCommon
 
 Partial Public Class clsCalculate
 #Region "검사"

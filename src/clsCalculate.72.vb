@@ -1,17 +1,17 @@
 Option Strict Off
 Option Explicit On
 
-Imports cspModels
-Imports cspModels.Common
-Imports cspModels.ViewModels
-Imports cspRefInterface
-Imports cspModCommon
-Imports cspModCommon.modCommon
+Imports pelnodexModels
+Imports pelnodexModels.Common
+Imports pelnodexModels.ViewModels
+Imports pelnodexRefInterface
+Imports pelnodexModCommon
+Imports pelnodexModCommon.modCommon
 
 Partial Public Class clsCalculate
 	
 	
-	Private Sub sisulCalculateCheck(ByRef adR As cspCalculateStructure.clsCalculateStructure.calculateDateRecord, ByRef ojyR As cspCalculateStructure.clsCalculateStructure.jyRecord)
+	Private Sub sisulCalculateCheck(ByRef adR As ixdeRelStructure.clsCalculateStructure.calculateDateRecord, ByRef ojyR As ixdeRelStructure.clsCalculateStructure.jyRecord)
 		Dim owJumsu As Double
 		
 		
@@ -109,7 +109,7 @@ Partial Public Class clsCalculate
 		End If
 	End Sub
 	
-	Private Sub sisulCalculateCheck20170701(ByRef adR As cspCalculateStructure.clsCalculateStructure.calculateDateRecord, ByRef ojyR As cspCalculateStructure.clsCalculateStructure.jyRecord)
+	Private Sub sisulCalculateCheck20170701(ByRef adR As ixdeRelStructure.clsCalculateStructure.calculateDateRecord, ByRef ojyR As ixdeRelStructure.clsCalculateStructure.jyRecord)
 		Dim strJunganBun As String
 		Dim owJumsu As Double
 		
@@ -200,7 +200,7 @@ Partial Public Class clsCalculate
 		End If
 	End Sub
 	
-	Private Sub gumsaCalculateCheckH(ByRef adR As cspCalculateStructure.clsCalculateStructure.calculateDateRecord, ByRef ojyR As cspCalculateStructure.clsCalculateStructure.jyRecord)
+	Private Sub gumsaCalculateCheckH(ByRef adR As ixdeRelStructure.clsCalculateStructure.calculateDateRecord, ByRef ojyR As ixdeRelStructure.clsCalculateStructure.jyRecord)
         Dim owJumsu As Double = 0
 
         If ojyR.AddPct > 0 Then
@@ -213,7 +213,7 @@ Partial Public Class clsCalculate
         ojyR.Danga += owJumsu
     End Sub
 	
-	Public Sub timesCalculateCheck(ByRef adR As cspCalculateStructure.clsCalculateStructure.calculateDateRecord, ByRef ojyR As cspCalculateStructure.clsCalculateStructure.jyRecord)
+	Public Sub timesCalculateCheck(ByRef adR As ixdeRelStructure.clsCalculateStructure.calculateDateRecord, ByRef ojyR As ixdeRelStructure.clsCalculateStructure.jyRecord)
 		'계산 가능 데이타
 		
 		'토요삭감인것, 상대가치점수포기, 종수제 항목, 검사법 항목은 제외

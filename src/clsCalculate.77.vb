@@ -1,5 +1,5 @@
-Imports cspModCommon.modCommon
-Imports cspCalculateStructure.clsCalculateStructure
+Imports pelnodexModCommon.modCommon
+Imports ixdeRelStructure.clsCalculateStructure
 
 Partial Public Class clsCalculate
 	

@@ -1,16 +1,16 @@
 Option Strict Off
 Option Explicit On
 
-Imports cspCalculate.modCalculate
-Imports cspModCommon.modCommon
-Imports cspRefInterface.refInterface
-Imports cspVarSetup.varSetup
+Imports ixdeRel.modCalculate
+Imports pelnodexModCommon.modCommon
+Imports pelnodexRefInterface.refInterface
+Imports pelnodexVarSetup.varSetup
 Imports MySql.Data.MySqlClient
-Imports cspModels.modelDrug
-Imports cspModels.modelTables
-Imports cspModels.modelsBase
-Imports cspModels.modOldJaws
-Imports cspCalculateStructure.clsCalculateStructure
+Imports pelnodexModels.modelDrug
+Imports pelnodexModels.modelTables
+Imports pelnodexModels.modelsBase
+Imports pelnodexModels.modOldJaws
+Imports ixdeRelStructure.clsCalculateStructure
 
 
 Partial Public Class clsCalculate

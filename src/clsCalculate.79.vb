@@ -1,8 +1,8 @@
 Option Strict Off
 Option Explicit On
 
-Imports cspModCommon
-Imports cspCalculateStructure
+Imports pelnodexModCommon
+Imports ixdeRelStructure
 Imports System.windows.forms
 
 Partial Public Class clsCalculate

@@ -2,8 +2,8 @@ Option Strict Off
 Option Explicit On
 
 Imports System.Windows.Forms
-Imports cspCalculateStructure.clsCalculateStructure
-Imports cspModCommon
+Imports ixdeRelStructure.clsCalculateStructure
+Imports pelnodexModCommon
 Imports MySql.Data.MySqlClient
 
 Partial Public Class clsCalculate

@@ -1,11 +1,11 @@
-Imports cspCalculateStructure.clsCalculateStructure
+Imports ixdeRelStructure.clsCalculateStructure
 Imports System.Windows.Forms
-Imports cspCalculateStructure.newInfoClass
+Imports ixdeRelStructure.newInfoClass
 
-Imports cspModCommon.modCommon
-Imports cspRefInterface.modRefYaksokInterface
-Imports cspRefInterface.frmRefYaksokInterface
-Imports cspVarSetup.varCommon
+Imports pelnodexModCommon.modCommon
+Imports pelnodexRefInterface.modRefYaksokInterface
+Imports pelnodexRefInterface.frmRefYaksokInterface
+Imports pelnodexVarSetup.varCommon
 
 Partial Public Class clsCalculate
 

@@ -3,11 +3,11 @@ Option Explicit On
 
 Imports MySql.Data.MySqlClient
 Imports Microsoft.VisualBasic
-Imports cspCalculateStructure.clsCalculateStructure
-Imports cspRefInterface
-Imports cspVarSetup
-Imports cspModels
-Imports cspModCommon.modCommon
+Imports ixdeRelStructure.clsCalculateStructure
+Imports pelnodexRefInterface
+Imports pelnodexVarSetup
+Imports pelnodexModels
+Imports pelnodexModCommon.modCommon
 
 Partial Public Class clsCalculate
 

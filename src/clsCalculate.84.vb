@@ -1,8 +1,8 @@
 Imports MySql.Data.MySqlClient
-Imports cspCalculateStructure.clsCalculateStructure
-Imports cspCalculate.clsCalculate
-Imports cspModCommon.modCommon
-Imports cspModels
+Imports ixdeRelStructure.clsCalculateStructure
+Imports ixdeRel.clsCalculate
+Imports pelnodexModCommon.modCommon
+Imports pelnodexModels
 
 Partial Public Class clsCalculate
 

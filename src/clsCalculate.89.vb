@@ -1,9 +1,9 @@
 Option Strict Off
 Option Explicit On
 
-Imports cspModCommon.modCommon
+Imports pelnodexModCommon.modCommon
 
-Imports cspCalculateStructure.clsCalculateStructure
+Imports ixdeRelStructure.clsCalculateStructure
 
 Partial Public Class clsCalculate
 

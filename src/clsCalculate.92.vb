@@ -1,7 +1,7 @@
 Imports Microsoft.VisualBasic.Strings
-Imports cspCalculateStructure.clsCalculateStructure
-Imports cspModels.modelCalculate
-Imports cspModCommon.modCommon
+Imports ixdeRelStructure.clsCalculateStructure
+Imports pelnodexModels.modelCalculate
+Imports pelnodexModCommon.modCommon
 Imports System.Math
 
 Partial Public Class clsCalculate

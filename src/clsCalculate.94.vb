@@ -1,13 +1,13 @@
 Option Strict Off
 Option Explicit On
 
-Imports cspCalculateStructure.clsCalculateStructure
-Imports cspVarSetup.VarSetup
-Imports cspModCommon.modCommon
-Imports cspModels.vModels
-Imports cspModels.msModels
-Imports cspCalculate.modCalculate
-Imports cspRefInterface.RefInterface
+Imports ixdeRelStructure.clsCalculateStructure
+Imports pelnodexVarSetup.VarSetup
+Imports pelnodexModCommon.modCommon
+Imports pelnodexModels.vModels
+Imports pelnodexModels.msModels
+Imports ixdeRel.modCalculate
+Imports pelnodexRefInterface.RefInterface
 
 Partial Public Class clsCalculate
     Public Sub npBonCalculate(ByRef acR As accountCalculateRecord, ByRef adR As calculateDateRecord)

@@ -1,8 +1,8 @@
 Imports MySql.Data.MySqlClient
 Imports System.Math
-Imports cspCalculateStructure.clsCalculateStructure
-Imports cspRefInterface.IRefInterface
-Imports cspModCommon
+Imports ixdeRelStructure.clsCalculateStructure
+Imports pelnodexRefInterface.IRefInterface
+Imports pelnodexModCommon
 
 Partial Public Class clsCalculate
 

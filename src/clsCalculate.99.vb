@@ -1,15 +1,15 @@
 Option Strict Off
 Option Explicit On
 
-Imports cspCalculateStructure.clsCalculateStructure
+Imports ixdeRelStructure.clsCalculateStructure
 Imports Microsoft.VisualBasic
 Imports System.Data.SqlClient
-Imports cspCalculateStructure
-Imports cspModCommon
-Imports cspCalculate.clsCalculateMethod
-Imports cspCalculate.clsDoCalculate
-Imports cspCalculate.clsRecordCT
-Imports cspCalculate.clsGetTakeAmt
+Imports ixdeRelStructure
+Imports pelnodexModCommon
+Imports ixdeRel.clsCalculateMethod
+Imports ixdeRel.clsDoCalculate
+Imports ixdeRel.clsRecordCT
+Imports ixdeRel.clsGetTakeAmt
 
 Partial Public Class clsCalculate
 

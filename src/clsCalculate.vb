@@ -1,11 +1,11 @@
 Option Strict Off
 Option Explicit On
 
-Imports cspModCommon.clsCalcModule
-Imports cspCalculateStructure.clsCalculateStructure
-Imports cspVarSetup.clsVarSetup
-Imports cspModCommon.modCommon
-Imports cspModels.Cs2002
+Imports pelnodexModCommon.clsCalcModule
+Imports ixdeRelStructure.clsCalculateStructure
+Imports pelnodexVarSetup.clsVarSetup
+Imports pelnodexModCommon.modCommon
+Imports pelnodexModels.Cs2002
 Imports MySql.Data.MySqlClient
 
 Partial Public Class clsCalculate
@@ -421,7 +421,7 @@ Partial Public Class clsCalculate
             Dim exptMsg As New System.Exception("에러내용 : " & ex.StackTrace & vbCrLf & _
                                                 "쿼리 : " & s)
 
-            Ref.CspLogs.LoggingErrorAsync(exptMsg)
+            Ref.PelnodexLogs.LoggingErrorAsync(exptMsg)
             sutakJungjiSeek = "99991231"
 
         End Try
@@ -448,7 +448,7 @@ Partial Public Class clsCalculate
                 "        AND ls_ymd <= @Ymd " & vbCrLf & _
                 "        ORDER BY ls_ymd DESC "
 
-            Dim lst As cspModels.Cs2002.LabSite = DpQueryFirst(Of cspModels.Cs2002.LabSite)(myCon, s, New With {.labSite = labSite, .Ymd = Ymd}, "cs2002")
+            Dim lst As pelnodexModels.Cs2002.LabSite = DpQueryFirst(Of pelnodexModels.Cs2002.LabSite)(myCon, s, New With {.labSite = labSite, .Ymd = Ymd}, "cs2002")
 
             If lst Is Nothing Then
                 Grade1 = 0
@@ -465,7 +465,7 @@ Partial Public Class clsCalculate
             Dim exptMsg As New System.Exception("에러내용 : " & ex.StackTrace & vbCrLf & _
                                                 "쿼리 : " & s)
 
-            Ref.CspLogs.LoggingErrorAsync(exptMsg)
+            Ref.PelnodexLogs.LoggingErrorAsync(exptMsg)
             labSiteQualitySeek = ""
 
         End Try
@@ -493,7 +493,7 @@ Partial Public Class clsCalculate
             Dim exptMsg As New System.Exception("에러내용 : " & ex.StackTrace & vbCrLf & _
                                                 "쿼리 : " & s)
 
-            Ref.CspLogs.LoggingErrorAsync(exptMsg)
+            Ref.PelnodexLogs.LoggingErrorAsync(exptMsg)
             dpHosTypeSeek = ""
 
         End Try
@@ -597,7 +597,7 @@ Partial Public Class clsCalculate
             Dim exptMsg As New System.Exception("에러내용 : " & ex.StackTrace & vbCrLf &
                                             "쿼리 : " & s)
 
-            Ref.CspLogs.LoggingErrorAsync(exptMsg)
+            Ref.PelnodexLogs.LoggingErrorAsync(exptMsg)
             baseJumsuSeek = Jumdan
 
         End Try

@@ -1,7 +1,7 @@
-Imports cspCalculateStructure.clsCalculateStructure
-Imports cspModCommon.modCommon
-Imports cspModels.modHanjaView
-Imports cspModels.modSmsValue
+Imports ixdeRelStructure.clsCalculateStructure
+Imports pelnodexModCommon.modCommon
+Imports pelnodexModels.modHanjaView
+Imports pelnodexModels.modSmsValue
 
 Partial Public Class clsCalculate
     ''' <summary>

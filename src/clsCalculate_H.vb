@@ -1,8 +1,8 @@
 Imports System.Data.OleDb
-Imports cspCalculateStructure.clsCalculateStructure
-Imports cspModCommon.clsCalcModule
-Imports cspVarSetup.varSetup
-Imports cspRefInterface.Interface1
+Imports ixdeRelStructure.clsCalculateStructure
+Imports pelnodexModCommon.clsCalcModule
+Imports pelnodexVarSetup.varSetup
+Imports pelnodexRefInterface.Interface1
 
 Partial Public Class clsCalculate
 

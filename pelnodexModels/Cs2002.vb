@@ -1,0 +1,2 @@
+Namespace Cs2002
+End Namespace
