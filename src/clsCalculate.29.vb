@@ -1000,7 +1000,7 @@ Partial Public Class clsCalculate
                     If Trim(.Jy21) = "1" Then .Jy22 = clsCalcModule.getYsFormula("0", .ysCode, adR.jrR.Ymd, .Jy23, .Jy24, .Jy35, .Jy39) '수식내역       
 
                     If Trim(.Jy21) = "1" And Trim(.Jy22) <> "" Then
-                        .Ilto = clsCalcModule.ysFormulaCalculation(.Ilto, .Haesu, .Jy22, .Jy23, .Jy24, .Jy35, .Jy39)
+                        .Ilto = ysFormulaCalculation(.Ilto, .Haesu, .Jy22, .Jy23, .Jy24, .Jy35, .Jy39)
                         .Htoyak = RoundD(.Ilto / .Haesu, 4, False, "")
                     End If
 

@@ -188,7 +188,7 @@ Partial Public Class clsCalculate
         ' Walks backward from tymd's month to Ibymd's month, and sDay holds the month number:
         ' 202401 steps to 202312. The walk stops early once a month reports a break.
         Do While Trim(sTemp) >= Left(Ibymd, 6)
-            monthTermSeek(sTemp, Ibymd, tymd, tmpStartRoom, tmpEndRoom)
+            clsCalcModule.monthTermSeek(sTemp, Ibymd, tymd, tmpStartRoom, tmpEndRoom)
 
             isoExit = False
             tmpYuhyung = ItR.Yuhyung
@@ -426,7 +426,7 @@ Partial Public Class clsCalculate
                 If chungTrue And UCase(Trim(WSREC.Setup4)) = "Y" Then
                     tbl = "cjr" & tStartYm
                 End If
-                monthTermSeek(tStartYm, Symd, Eymd, monthStartymd, monthEndymd)
+                clsCalcModule.monthTermSeek(tStartYm, Symd, Eymd, monthStartymd, monthEndymd)
                 calIlsu = 0
                 ' Inclusive count: 20240401 to 20240430 gives 30.
                 calIlsu = DateDiff(DateInterval.Day,

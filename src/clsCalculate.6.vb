@@ -116,7 +116,7 @@ Partial Public Class clsCalculate
         Dim wDrgIlsu As Integer = 0
         Try
             ' This is an inclusive count, so 20240101 to 20240103 gives 3.
-            Dim fymdIlsu As Integer = DateDiff(DateInterval.Day, Format(Val(Symd), "0000-00-00"), Format(Val(Eymd), "0000-00-00")) + 1
+            Dim fymdIlsu As Integer = DateDiff("d", Format(Val(Symd), "0000-00-00"), Format(Val(Eymd), "0000-00-00")) + 1
             Total = jinryoTermCalculateDS(cdsR, Saup, "1", itR.Chart, Yuhyung, Symd, Eymd, "", icuIlsu, SoIlsu)
 
             ' DRG days are counted only when the period starts on or after 20110901.

@@ -1,0 +1,144 @@
+' The caller's part of ixdeRel, as the program that loads the library does it: open the
+' connection, fill the settings, call the library's entry points and show what they wrote.
+Imports System.IO
+Imports System.Reflection
+Imports ixdeRel
+Imports ixdeRelStructure.clsCalculateStructure
+Imports pelnodexModCommon
+Imports MySql.Data.MySqlClient
+
+Public Module Settings
+
+    ''' <summary>
+    ''' Reads "Name=Value" lines: Connection (IXDEREL_CONNECTION overrides it), Site, a WSREC
+    ''' field by name, or "Site.Field" for WorkRecords(Site). Opens modCommon.myCon.
+    ''' </summary>
+    Public Sub Load(ByVal path As String)
+        Dim conStr As String = "", site As Integer = 1
+        Dim ws As Object = New modCommon.SuRec
+        ReDim modCommon.WorkRecords(99)
+        For Each line As String In File.ReadAllLines(path)
+            Dim i As Integer = line.IndexOf("="c)
+            If line.Trim() = "" OrElse line.TrimStart().StartsWith("#") OrElse i < 0 Then Continue For
+            Dim k As String = line.Substring(0, i).Trim(), v As String = line.Substring(i + 1).Trim()
+            If k = "Connection" Then
+                conStr = v
+            ElseIf k = "Site" Then
+                site = CInt(v)
+            ElseIf k.StartsWith("Site.") Then
+                Dim kw As Object = modCommon.WorkRecords(site)
+                SetField(kw, k.Substring(5), v)
+                modCommon.WorkRecords(site) = CType(kw, modCommon.KwaSuRec)
+            Else
+                SetField(ws, k, v)
+            End If
+        Next
+        modCommon.WSREC = CType(ws, modCommon.SuRec)
+        conStr = If(Environment.GetEnvironmentVariable("IXDEREL_CONNECTION"), conStr)
+        modCommon.myCon = New MySqlConnection(conStr)
+        modCommon.myCon.Open()
+    End Sub
+
+    ''' <summary>Sets a public field of a boxed record from text, by its name.</summary>
+    Public Sub SetField(ByVal target As Object, ByVal name As String, ByVal value As String)
+        Dim f As FieldInfo = target.GetType().GetField(name, BindingFlags.Public Or BindingFlags.Instance Or BindingFlags.IgnoreCase)
+        If f Is Nothing Then Throw New ArgumentException("unknown setting: " & name)
+        f.SetValue(target, Convert.ChangeType(value, f.FieldType))
+    End Sub
+
+End Module
+
+Public Module Program
+
+    Private Const usage As String = "usage: ixdeRelExample subject Name=Value ... (rvSubjectListStructure fields: Saup Weibgu Chart Yuhyung Symd Eymd Ibymd Hanbang ...)" & vbLf &
+                                    "       ixdeRelExample day Saup=.. Weibgu=.. Chart=.. Yuhyung=.. Ymd=.. [Ibymd=..] [Hanbang=True]"
+
+    Public Function Main(ByVal args As String()) As Integer
+        If args.Length < 2 Then Console.Error.WriteLine(usage) : Return 2
+        Settings.Load(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "example.settings"))
+        Try
+            Select Case args(0)
+                Case "subject" : Return Subject(args)
+                Case "day" : Return Day(args)
+            End Select
+        Finally
+            modCommon.myCon.Close()
+        End Try
+        Console.Error.WriteLine(usage)
+        Return 2
+    End Function
+
+    ''' <summary>Prices a claim subject with clsCalculateDetail.jinryoCalculateStart and prints the review rows written.</summary>
+    Private Function Subject(ByVal args As String()) As Integer
+        Dim rvslS As New rvSubjectListStructure
+        rvslS.Initialize()
+        Dim box As Object = rvslS
+        For Each a As String In args.Skip(1)
+            Settings.SetField(box, a.Split("="c)(0), a.Substring(a.IndexOf("="c) + 1))
+        Next
+        rvslS = CType(box, rvSubjectListStructure)
+        If Not New clsCalculateDetail().jinryoCalculateStart(rvslS) Then
+            Console.Error.WriteLine("jinryoCalculateStart returned False")
+            Return 1
+        End If
+        Dim p As New With {.chart = rvslS.Chart, .s = rvslS.Symd, .e = rvslS.Eymd}
+        Print("rvlist", "SELECT rl_auto, rl_ymd, rl_weibgu, rl_yuhyung, rl_jinchal, rl_chongkumak, rl_bonkumak, rl_chungkumak FROM review.rvlist WHERE rl_chart = @chart AND rl_ymd BETWEEN @s AND @e ORDER BY rl_ymd", p)
+        For y As Integer = CInt(Left(rvslS.Symd, 4)) To CInt(Left(rvslS.Eymd, 4))
+            Print("rvtr" & y, "SELECT rt_ymd, rt_yscode, rt_ysmyung, rt_danga, rt_ilto, rt_haesu, rt_chongto, rt_kumak FROM review.rvtr" & y & " WHERE rt_chart = @chart AND rt_ymd BETWEEN @s AND @e ORDER BY rt_ymd, rt_seq", p)
+        Next
+        Print("rvdis", "SELECT rd_ymd, rd_seq, rd_skcode, rd_korname FROM review.rvdis WHERE rd_chart = @chart AND rd_ymd BETWEEN @s AND @e ORDER BY rd_ymd, rd_seq", p)
+        Return 0
+    End Function
+
+    ''' <summary>Prices one visit day with clsCalculate.dateCalculate, as the cashier does, and prints its totals.</summary>
+    Private Function Day(ByVal args As String()) As Integer
+        Dim a As Dictionary(Of String, String) = args.Skip(1).ToDictionary(Function(x) x.Split("="c)(0), Function(x) x.Substring(x.IndexOf("="c) + 1), StringComparer.OrdinalIgnoreCase)
+        Dim hanbang As Boolean = a.ContainsKey("Hanbang") AndAlso CBool(a("Hanbang"))
+        Dim ymd As String = a("Ymd"), saup As String = a("Saup")
+        Dim db As String = If(hanbang, modCommon.WSREC.MisDir, modCommon.WSREC.JinryoDir) & saup
+        Dim calc As New clsCalculate
+        Dim wjR As New wjtRecord, itR As New ittRecord, cdsR As New calculateDataSetRecord
+        calc.dllSetting(modCommon.myCon, modCommon.WSREC, modCommon.WorkRecords, hanbang, False, False, False, False, False, True)
+        If Not calc.injukReadFromChart(wjR, a("Chart"), a("Yuhyung"), ymd, False, "", False, "", "", "") Then Return Fail("injukReadFromChart")
+        If a.ContainsKey("Ibymd") AndAlso Not calc.ibwonReadFromChart(itR, 0, 0, a("Chart"), a("Ibymd"), a("Yuhyung"), wjR.Jumin, wjR.Suname, "", "", "", "") Then Return Fail("ibwonReadFromChart")
+        Dim sql As String = calc.jrQueryMaking(saup, a("Weibgu"), a("Chart"), a("Yuhyung"), "", ymd, ymd, db, If(hanbang, "hjinryo", "jinryo"), itR.Kwamok, itR.Jaboyn, False, hanbang)
+        If sql = "" Then Return Fail("no visit table for " & ymd)
+        For Each row As DataRow In modCommon.My_SELECT(modCommon.myCon, sql, modCommon.WSREC.DBDir).Rows
+            Dim adR As New calculateDateRecord
+            adR.Initialize()
+            adR.jrR = calc.jrReadFromRs(row, wjR.Jumin, itR, False, db, "jr" & Left(ymd, 6), cdsR)
+            adR.kbysR = calc.kibonRead(adR.jrR.Saup, ymd, adR.jrR.Yuhyung, hanbang, False, Nothing)
+            adR.hinfoR = calc.hospitalInfoRead(adR.jrR.Saup, ymd)
+            If hanbang Then
+                calc.jyReadDateH(adR, db, "jy" & Left(ymd, 6), itR, False, False, "", False, "", "0")
+            Else
+                calc.jyReadDate(adR, db, "jy" & Left(ymd, 6), itR, False, False, "", False, "", "0")
+            End If
+            Dim msg As String = ""
+            If Not calc.dateCalculate(adR, wjR, itR, hanbang, modCommon.WSREC.preCheckUsing, msg) Then Return Fail("dateCalculate")
+            Console.WriteLine("{0} {1} chart {2}: total {3}, patient {4}, insurer {5}", adR.jrR.Ymd, adR.jrR.Jinchal, adR.jrR.Chart, adR.totR.chongKumak, adR.totR.bonKumak, adR.totR.chungKumak)
+            If msg <> "" Then Console.WriteLine("pre-check: " & msg)
+        Next
+        Return 0
+    End Function
+
+    Private Function Fail(ByVal what As String) As Integer
+        Console.Error.WriteLine(what & " returned False")
+        Return 1
+    End Function
+
+    Private Sub Print(ByVal title As String, ByVal sql As String, ByVal p As Object)
+        Console.WriteLine("== " & title)
+        Using cmd As New MySqlCommand(sql, modCommon.myCon)
+            For Each pi As PropertyInfo In p.GetType().GetProperties()
+                cmd.Parameters.AddWithValue("@" & pi.Name, pi.GetValue(p))
+            Next
+            Using r As MySqlDataReader = cmd.ExecuteReader()
+                While r.Read()
+                    Console.WriteLine(String.Join(" | ", Enumerable.Range(0, r.FieldCount).Select(Function(i) r.GetValue(i).ToString())))
+                End While
+            End Using
+        End Using
+    End Sub
+
+End Module
