@@ -2787,7 +2787,7 @@ Public Class clsCalculateStructure
     Public Structure rvCalculateStructure
         Public cdsR As calculateDataSetRecord
         Public itR As ittRecord
-        Public jinryoIlsu As Double
+        Public jinryoIlsu As Integer
         Public mediIlsu As Integer
         Public rvdS() As rvDetailStructure
         Public rvilS As rvInListStructure
