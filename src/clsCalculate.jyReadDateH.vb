@@ -156,7 +156,7 @@ Partial Public Class clsCalculate
                             rx.Rxls = DpQuery(Of HerbsRxlModel)(myCon,
                                 " SELECT rxl_amount AS Amount, rxl_danga AS Danga, rxl_gagam AS Gagam FROM herbsrx, herbsrxl " &
                                 " WHERE rxl_rxauto = rx_auto AND rx_jyauto = @jyAuto AND rx_ymd = @Ymd ORDER BY rxl_auto ",
-                                rxKey, dbName).ToList()
+                                rxKey, dbName)
                             .Kind = "1"
                             .obj = rx
                             .Danga = herbsDangaCalculate(rx, .Ymd)
