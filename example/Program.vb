@@ -15,7 +15,9 @@ Public Module Settings
     ''' </summary>
     Public Sub Load(ByVal path As String)
         Dim conStr As String = "", site As Integer = 1
-        Dim ws As Object = New modCommon.SuRec
+        ' ValueType, not Object: VB copies a boxed structure on every pass as Object, so the fields
+        ' set below would land on copies.
+        Dim ws As ValueType = New modCommon.SuRec
         ReDim modCommon.WorkRecords(99)
         For Each line As String In File.ReadAllLines(path)
             Dim i As Integer = line.IndexOf("="c)
@@ -26,7 +28,7 @@ Public Module Settings
             ElseIf k = "Site" Then
                 site = CInt(v)
             ElseIf k.StartsWith("Site.") Then
-                Dim kw As Object = modCommon.WorkRecords(site)
+                Dim kw As ValueType = modCommon.WorkRecords(site)
                 SetField(kw, k.Substring(5), v)
                 modCommon.WorkRecords(site) = CType(kw, modCommon.KwaSuRec)
             Else
@@ -40,7 +42,7 @@ Public Module Settings
     End Sub
 
     ''' <summary>Sets a public field of a boxed record from text, by its name.</summary>
-    Public Sub SetField(ByVal target As Object, ByVal name As String, ByVal value As String)
+    Public Sub SetField(ByVal target As ValueType, ByVal name As String, ByVal value As String)
         Dim f As FieldInfo = target.GetType().GetField(name, BindingFlags.Public Or BindingFlags.Instance Or BindingFlags.IgnoreCase)
         If f Is Nothing Then Throw New ArgumentException("unknown setting: " & name)
         f.SetValue(target, Convert.ChangeType(value, f.FieldType))
@@ -72,7 +74,7 @@ Public Module Program
     Private Function Subject(ByVal args As String()) As Integer
         Dim rvslS As New rvSubjectListStructure
         rvslS.Initialize()
-        Dim box As Object = rvslS
+        Dim box As ValueType = rvslS
         For Each a As String In args.Skip(1)
             Settings.SetField(box, a.Split("="c)(0), a.Substring(a.IndexOf("="c) + 1))
         Next
@@ -81,12 +83,14 @@ Public Module Program
             Console.Error.WriteLine("jinryoCalculateStart returned False")
             Return 1
         End If
-        Dim p As New With {.chart = rvslS.Chart, .s = rvslS.Symd, .e = rvslS.Eymd}
-        Print("rvlist", "SELECT rl_auto, rl_ymd, rl_weibgu, rl_yuhyung, rl_jinchal, rl_chongkumak, rl_bonkumak, rl_chungkumak FROM review.rvlist WHERE rl_chart = @chart AND rl_ymd BETWEEN @s AND @e ORDER BY rl_ymd", p)
+        ' The live rows (dc below "1") of this subject's days, Western or Oriental-medicine, and their details.
+        Dim p As New With {.chart = rvslS.Chart, .weibgu = rvslS.Weibgu, .hanbang = If(rvslS.Hanbang, "Y", ""), .s = rvslS.Symd, .e = rvslS.Eymd}
+        Const days As String = " SELECT rl_auto FROM review.rvlist WHERE rl_chart = @chart AND rl_weibgu = @weibgu AND rl_hanbang = @hanbang AND rl_ymd BETWEEN @s AND @e AND rl_dc < '1' "
+        Print("rvlist", "SELECT rl_ymd, rl_weibgu, rl_yuhyung, rl_jinchal, rl_chojae, rl_suname FROM review.rvlist WHERE rl_auto IN (" & days & ") ORDER BY rl_ymd", p)
         For y As Integer = CInt(Left(rvslS.Symd, 4)) To CInt(Left(rvslS.Eymd, 4))
-            Print("rvtr" & y, "SELECT rt_ymd, rt_yscode, rt_ysmyung, rt_danga, rt_ilto, rt_haesu, rt_chongto, rt_kumak FROM review.rvtr" & y & " WHERE rt_chart = @chart AND rt_ymd BETWEEN @s AND @e ORDER BY rt_ymd, rt_seq", p)
+            Print("rvtr" & y, "SELECT rt_ymd, rt_yscode, rt_ysmyung, rt_danga, rt_ilto, rt_chongto, rt_kumak FROM review.rvtr" & y & " WHERE rt_rlauto IN (" & days & ") AND rt_dc < '1' ORDER BY rt_ymd, rt_seq", p)
         Next
-        Print("rvdis", "SELECT rd_ymd, rd_seq, rd_skcode, rd_korname FROM review.rvdis WHERE rd_chart = @chart AND rd_ymd BETWEEN @s AND @e ORDER BY rd_ymd, rd_seq", p)
+        Print("rvdis", "SELECT rd_ymd, rd_seq, rd_skcode, rd_korname FROM review.rvdis WHERE rd_rlauto IN (" & days & ") AND rd_dc < '1' ORDER BY rd_ymd, rd_seq", p)
         Return 0
     End Function
 
@@ -97,10 +101,14 @@ Public Module Program
         Dim ymd As String = a("Ymd"), saup As String = a("Saup")
         Dim db As String = If(hanbang, modCommon.WSREC.MisDir, modCommon.WSREC.JinryoDir) & saup
         Dim calc As New clsCalculate
-        Dim wjR As New wjtRecord, itR As New ittRecord, cdsR As New calculateDataSetRecord
+        Dim wjR As New wjtRecord, itR As New ittRecord, swR As New swRecord, cdsR As New calculateDataSetRecord
+        wjR.Initialize()
+        itR.Initialize()
+        swR.Initialize()
         calc.dllSetting(modCommon.myCon, modCommon.WSREC, modCommon.WorkRecords, hanbang, False, False, False, False, False, True)
-        If Not calc.injukReadFromChart(wjR, a("Chart"), a("Yuhyung"), ymd, False, "", False, "", "", "") Then Return Fail("injukReadFromChart")
-        If a.ContainsKey("Ibymd") AndAlso Not calc.ibwonReadFromChart(itR, 0, 0, a("Chart"), a("Ibymd"), a("Yuhyung"), wjR.Jumin, wjR.Suname, "", "", "", "") Then Return Fail("ibwonReadFromChart")
+        ' injukReadFromChart returns its Boolean as text, so it is compared as the library compares it.
+        If calc.injukReadFromChart(wjR, a("Chart"), a("Yuhyung"), ymd, False, "", False, "", "", "") = False Then Return Fail("injukReadFromChart")
+        If a.ContainsKey("Ibymd") AndAlso Not calc.ibwonReadFromYmd(itR, a("Chart"), a("Yuhyung"), ymd, wjR.Jumin, wjR.Suname, "", False, a("Ibymd")) Then Return Fail("ibwonReadFromYmd")
         Dim sql As String = calc.jrQueryMaking(saup, a("Weibgu"), a("Chart"), a("Yuhyung"), "", ymd, ymd, db, If(hanbang, "hjinryo", "jinryo"), itR.Kwamok, itR.Jaboyn, False, hanbang)
         If sql = "" Then Return Fail("no visit table for " & ymd)
         For Each row As DataRow In modCommon.My_SELECT(modCommon.myCon, sql, modCommon.WSREC.DBDir).Rows
@@ -109,8 +117,14 @@ Public Module Program
             adR.jrR = calc.jrReadFromRs(row, wjR.Jumin, itR, False, db, "jr" & Left(ymd, 6), cdsR)
             adR.kbysR = calc.kibonRead(adR.jrR.Saup, ymd, adR.jrR.Yuhyung, hanbang, False, Nothing)
             adR.hinfoR = calc.hospitalInfoRead(adR.jrR.Saup, ymd)
+            ' The day's diagnoses and the patient's conditions come before the orders, as in jinryoCalculateStart.
+            calc.skReadFromTerm(adR.jsR, saup, a("Weibgu"), a("Chart"), a("Yuhyung"), ymd, ymd, itR, swR, False, "", "", False, adR.jrR.Jinchal, "", "", "0")
+            calc.patientConditionCheck(adR, swR, wjR, itR, False, False)
             If hanbang Then
                 calc.jyReadDateH(adR, db, "jy" & Left(ymd, 6), itR, False, False, "", False, "", "0")
+                ' dateCalculate adds the herbal fee lines itself, so the reader's copies (lines of a
+                ' prescription without one of their own) are dropped.
+                adR.jyR = adR.jyR.Where(Function(j, i) i = 0 OrElse Not (Trim(j.Kind) = "1" AndAlso j.obj Is Nothing)).ToArray()
             Else
                 calc.jyReadDate(adR, db, "jy" & Left(ymd, 6), itR, False, False, "", False, "", "0")
             End If

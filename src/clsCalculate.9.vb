@@ -38,7 +38,7 @@ AND bh_yuhyung = '{0}' ", MySqlHelper.EscapeString(yuhyung))
         wjR.Chart = Trim(chart)
         wjR.Suname = Trim(reader.Item("wj_suname") & "")
         wjR.cSuname = Trim(reader.Item("wj_csuname") & "")
-        If Trim(wjR.cSuname) = "" Then wjR.Suname = wjR.cSuname
+        If Trim(wjR.cSuname) <> "" Then wjR.Suname = wjR.cSuname
         wjR.Jumin = DecryptValue(Trim(reader.Item("wjjumin") & ""), Trim(reader.Item("wj_enctype") & ""))
         wjR.Gonjeno = Trim(reader.Item("wj_gongje") & "")
         wjR.Chamgo = Trim(reader.Item("wj_chamgo") & "")

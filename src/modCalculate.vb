@@ -1503,6 +1503,8 @@ Module modCalculate
                           '', '', '', '', '', '', '', '', '', '' ) "
 
             My_EXECUTE(myCon, inputQuery, "review")
+            ' The new row's id, which reviewTableInsert hands to the daily headers.
+            orvilS.Auto = myVal(My_SELECT(myCon, " SELECT LAST_INSERT_ID() ", "review").Rows(0)(0))
         End If
     End Sub
 
@@ -1516,19 +1518,24 @@ Module modCalculate
 
         rvlTableInsert(orvdS.rvlS, orvslS)
 
+        ' The details were built before their header had an id; each takes the header's id now.
         For i = 1 To UBound(orvdS.rvdS)
+            orvdS.rvdS(i).rlAuto = orvdS.rvlS.Auto
             rvdTableInsert(orvdS.rvdS(i), orvslS)
         Next
 
         For i = 1 To UBound(orvdS.rvrS)
+            orvdS.rvrS(i).rlAuto = orvdS.rvlS.Auto
             rvrTableInsert(orvdS.rvrS(i), orvslS)
         Next
 
         For i = 1 To UBound(orvdS.rvtS)
+            orvdS.rvtS(i).rlAuto = orvdS.rvlS.Auto
             rvtTableInsert(orvdS.rvtS(i), orvslS)
         Next
 
         For i = 1 To UBound(orvdS.rvpS)
+            orvdS.rvpS(i).rlAuto = orvdS.rvlS.Auto
             rvpTableInsert(orvdS.rvpS(i), orvslS)
         Next
     End Sub
@@ -1618,6 +1625,8 @@ Module modCalculate
                           DATE_FORMAT(now(),'%Y%m%d%H%i%s'), '', '', '', '', '', '', '', '', '', '', '', '' ) "
 
             My_EXECUTE(myCon, inputQuery, "review")
+            ' The new row's id, which its detail rows take as their rlauto.
+            orvlS.Auto = myVal(My_SELECT(myCon, " SELECT LAST_INSERT_ID() ", "review").Rows(0)(0))
         End If
     End Sub
     ''' <summary>
