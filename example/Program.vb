@@ -1,7 +1,5 @@
 ' The caller's part of ixdeRel, as the program that loads the library does it: open the
 ' connection, fill the settings, call the library's entry points and show what they wrote.
-Imports System.IO
-Imports System.Reflection
 Imports ixdeRel
 Imports ixdeRelStructure.clsCalculateStructure
 Imports pelnodexModCommon

@@ -1,8 +1,6 @@
 Option Strict Off
 Option Explicit On
 
-Imports System.Reflection
-Imports System.Windows.Forms
 Imports Dapper
 Imports MySql.Data.MySqlClient
 Imports ixdeRelStructure.clsCalculateStructure

@@ -1,4 +1,3 @@
-Imports System.Windows.Forms
 Imports MySql.Data.MySqlClient
 Imports ixdeRelStructure.clsCalculateStructure
 Imports pelnodexModCommon

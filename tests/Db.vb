@@ -1,7 +1,5 @@
-Imports System.IO
 Imports MySql.Data.MySqlClient
 Imports pelnodexModCommon
-Imports Xunit
 
 ' The library keeps its connection and settings in modCommon's globals, so tests run one at a time.
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>

@@ -1,7 +1,6 @@
 Imports ixdeRel
 Imports ixdeRelStructure.clsCalculateStructure
 Imports pelnodexModCommon
-Imports Xunit
 
 ''' <summary>
 ''' Job 1, a claim period priced and saved for review (clsCalculateDetail.jinryoCalculateStart), and

@@ -1,7 +1,6 @@
 Imports ixdeRel
 Imports ixdeRelStructure.clsCalculateStructure
 Imports pelnodexModCommon
-Imports Xunit
 
 ''' <summary>
 ''' Issue 11, jobs 5 to 10: the records the program reads and merges around the day calculation.
