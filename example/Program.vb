@@ -51,7 +51,7 @@ End Module
 Public Module Program
 
     Private Const usage As String = "usage: ixdeRelExample subject Name=Value ... (rvSubjectListStructure fields: Saup Weibgu Chart Yuhyung Symd Eymd Ibymd Hanbang ...)" & vbLf &
-                                    "       ixdeRelExample day Saup=.. Weibgu=.. Chart=.. Yuhyung=.. Ymd=.. [Ibymd=..] [Hanbang=True]"
+                                    "       ixdeRelExample day Saup=.. Weibgu=.. Chart=.. Yuhyung=.. Ymd=.. [Ibymd=..]"
 
     Public Function Main(ByVal args As String()) As Integer
         If args.Length < 2 Then Console.Error.WriteLine(usage) : Return 2
@@ -95,43 +95,50 @@ Public Module Program
     ''' <summary>Prices one visit day with clsCalculate.dateCalculate, as the cashier does, and prints its totals.</summary>
     Private Function Day(ByVal args As String()) As Integer
         Dim a As Dictionary(Of String, String) = args.Skip(1).ToDictionary(Function(x) x.Split("="c)(0), Function(x) x.Substring(x.IndexOf("="c) + 1), StringComparer.OrdinalIgnoreCase)
-        Dim hanbang As Boolean = a.ContainsKey("Hanbang") AndAlso CBool(a("Hanbang"))
-        Dim ymd As String = a("Ymd"), saup As String = a("Saup")
-        Dim db As String = If(hanbang, modCommon.WSREC.MisDir, modCommon.WSREC.JinryoDir) & saup
+        Dim msg As String = "", failed As String = ""
+        Dim days As List(Of calculateDateRecord) = PriceDay(a("Saup"), a("Weibgu"), a("Chart"), a("Yuhyung"), a("Ymd"), If(a.ContainsKey("Ibymd"), a("Ibymd"), ""), modCommon.WSREC.preCheckUsing, msg, failed)
+        If days Is Nothing Then Return Fail(failed)
+        For Each adR As calculateDateRecord In days
+            Console.WriteLine("{0} {1} chart {2}: total {3}, patient {4}, insurer {5}", adR.jrR.Ymd, adR.jrR.Jinchal, adR.jrR.Chart, adR.totR.chongKumak, adR.totR.bonKumak, adR.totR.chungKumak)
+        Next
+        If msg <> "" Then Console.WriteLine("pre-check: " & msg)
+        Return 0
+    End Function
+
+    ''' <summary>
+    ''' The cashier's steps for each Western-medicine visit of the day (an inpatient day with
+    ''' Ibymd): patient, admission, the visit, its settings, diagnoses and orders, then
+    ''' dateCalculate. Nothing, with the step in failed, when a call returns False.
+    ''' </summary>
+    Public Function PriceDay(ByVal saup As String, ByVal weibgu As String, ByVal chart As String, ByVal yuhyung As String, ByVal ymd As String, ByVal ibymd As String,
+                             ByVal preCheckStart As Boolean, ByRef msg As String, ByRef failed As String) As List(Of calculateDateRecord)
+        Dim db As String = modCommon.WSREC.JinryoDir & saup
         Dim calc As New clsCalculate
         Dim wjR As New wjtRecord, itR As New ittRecord, swR As New swRecord, cdsR As New calculateDataSetRecord
+        Dim days As New List(Of calculateDateRecord)
         wjR.Initialize()
         itR.Initialize()
         swR.Initialize()
-        calc.dllSetting(modCommon.myCon, modCommon.WSREC, modCommon.WorkRecords, hanbang, False, False, False, False, False, True)
+        calc.dllSetting(modCommon.myCon, modCommon.WSREC, modCommon.WorkRecords, False, False, False, False, False, False, True)
         ' injukReadFromChart returns its Boolean as text, so it is compared as the library compares it.
-        If calc.injukReadFromChart(wjR, a("Chart"), a("Yuhyung"), ymd, False, "", False, "", "", "") = False Then Return Fail("injukReadFromChart")
-        If a.ContainsKey("Ibymd") AndAlso Not calc.ibwonReadFromYmd(itR, a("Chart"), a("Yuhyung"), ymd, wjR.Jumin, wjR.Suname, "", False, a("Ibymd")) Then Return Fail("ibwonReadFromYmd")
-        Dim sql As String = calc.jrQueryMaking(saup, a("Weibgu"), a("Chart"), a("Yuhyung"), "", ymd, ymd, db, If(hanbang, "hjinryo", "jinryo"), itR.Kwamok, itR.Jaboyn, False, hanbang)
-        If sql = "" Then Return Fail("no visit table for " & ymd)
+        If calc.injukReadFromChart(wjR, chart, yuhyung, ymd, False, "", False, "", "", "") = False Then failed = "injukReadFromChart" : Return Nothing
+        If ibymd <> "" AndAlso Not calc.ibwonReadFromYmd(itR, chart, yuhyung, ymd, wjR.Jumin, wjR.Suname, "", False, ibymd) Then failed = "ibwonReadFromYmd" : Return Nothing
+        Dim sql As String = calc.jrQueryMaking(saup, weibgu, chart, yuhyung, "", ymd, ymd, db, "jinryo", itR.Kwamok, itR.Jaboyn)
+        If sql = "" Then failed = "jrQueryMaking (no visit table for " & ymd & ")" : Return Nothing
         For Each row As DataRow In modCommon.My_SELECT(modCommon.myCon, sql, modCommon.WSREC.DBDir).Rows
             Dim adR As New calculateDateRecord
             adR.Initialize()
             adR.jrR = calc.jrReadFromRs(row, wjR.Jumin, itR, False, db, "jr" & Left(ymd, 6), cdsR)
-            adR.kbysR = calc.kibonRead(adR.jrR.Saup, ymd, adR.jrR.Yuhyung, hanbang, False, Nothing)
+            adR.kbysR = calc.kibonRead(adR.jrR.Saup, ymd, adR.jrR.Yuhyung, False, False, Nothing)
             adR.hinfoR = calc.hospitalInfoRead(adR.jrR.Saup, ymd)
             ' The day's diagnoses and the patient's conditions come before the orders, as in jinryoCalculateStart.
-            calc.skReadFromTerm(adR.jsR, saup, a("Weibgu"), a("Chart"), a("Yuhyung"), ymd, ymd, itR, swR, False, "", "", False, adR.jrR.Jinchal, "", "", "0")
+            calc.skReadFromTerm(adR.jsR, saup, weibgu, chart, yuhyung, ymd, ymd, itR, swR, False, "", "", False, adR.jrR.Jinchal, "", "", "0")
             calc.patientConditionCheck(adR, swR, wjR, itR, False, False)
-            If hanbang Then
-                calc.jyReadDateH(adR, db, "jy" & Left(ymd, 6), itR, False, False, "", False, "", "0")
-                ' dateCalculate adds the herbal fee lines itself, so the reader's copies (lines of a
-                ' prescription without one of their own) are dropped.
-                adR.jyR = adR.jyR.Where(Function(j, i) i = 0 OrElse Not (Trim(j.Kind) = "1" AndAlso j.obj Is Nothing)).ToArray()
-            Else
-                calc.jyReadDate(adR, db, "jy" & Left(ymd, 6), itR, False, False, "", False, "", "0")
-            End If
-            Dim msg As String = ""
-            If Not calc.dateCalculate(adR, wjR, itR, hanbang, modCommon.WSREC.preCheckUsing, msg) Then Return Fail("dateCalculate")
-            Console.WriteLine("{0} {1} chart {2}: total {3}, patient {4}, insurer {5}", adR.jrR.Ymd, adR.jrR.Jinchal, adR.jrR.Chart, adR.totR.chongKumak, adR.totR.bonKumak, adR.totR.chungKumak)
-            If msg <> "" Then Console.WriteLine("pre-check: " & msg)
+            calc.jyReadDate(adR, db, "jy" & Left(ymd, 6), itR, False, False, "", False, "", "0")
+            If Not calc.dateCalculate(adR, wjR, itR, False, preCheckStart, msg) Then failed = "dateCalculate" : Return Nothing
+            days.Add(adR)
         Next
-        Return 0
+        Return days
     End Function
 
     Private Function Fail(ByVal what As String) As Integer

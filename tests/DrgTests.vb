@@ -85,23 +85,12 @@ Public Class DrgTests
         Return {itAuto, chAuto}
     End Function
 
-    ''' <summary>One inpatient day priced as the example's day command does it.</summary>
+    ''' <summary>One inpatient day priced through the example's day command.</summary>
     Private Shared Function PriceDay(ByVal chart As String, ByVal ymd As String) As calculateDateRecord
-        Dim calc As New clsCalculate
-        Dim wjR As New wjtRecord, itR As New ittRecord, swR As New swRecord, adR As New calculateDateRecord
-        wjR.Initialize() : itR.Initialize() : swR.Initialize() : adR.Initialize()
-        calc.dllSetting(modCommon.myCon, modCommon.WSREC, modCommon.WorkRecords, False, False, False, False, False, False, True)
-        Assert.Equal("True", calc.injukReadFromChart(wjR, chart, "04", ymd, False, "", False, "", "", ""))
-        Assert.True(calc.ibwonReadFromYmd(itR, chart, "04", ymd, wjR.Jumin, wjR.Suname, "", False, "20230306"))
-        Dim sql As String = calc.jrQueryMaking("01", "1", chart, "04", "", ymd, ymd, "jinryo01", "jinryo", itR.Kwamok, itR.Jaboyn, False, False)
-        adR.jrR = calc.jrReadFromRs(modCommon.My_SELECT(modCommon.myCon, sql, modCommon.WSREC.DBDir).Rows(0), wjR.Jumin, itR, False, "jinryo01", "jr202303", New calculateDataSetRecord)
-        adR.kbysR = calc.kibonRead("01", ymd, "04", False, False, Nothing)
-        adR.hinfoR = calc.hospitalInfoRead("01", ymd)
-        calc.skReadFromTerm(adR.jsR, "01", "1", chart, "04", ymd, ymd, itR, swR, False, "", "", False, adR.jrR.Jinchal, "", "", "0")
-        calc.patientConditionCheck(adR, swR, wjR, itR, False, False)
-        calc.jyReadDate(adR, "jinryo01", "jy202303", itR, False, False, "", False, "", "0")
-        Assert.True(calc.dateCalculate(adR, wjR, itR, False, False, ""))
-        Return adR
+        Dim msg As String = "", failed As String = ""
+        Dim days As List(Of calculateDateRecord) = ixdeRelExample.Program.PriceDay("01", "1", chart, "04", ymd, "20230306", False, msg, failed)
+        Assert.Equal("", failed)
+        Return days(0)
     End Function
 
 End Class

@@ -86,24 +86,12 @@ Public Class PricingTests
         Assert.Equal(orders, msg.Split({vbCrLf & "C|", "^3|"}, StringSplitOptions.None).Length - 1)
     End Sub
 
-    ''' <summary>The cashier's steps, as the example's day command takes them.</summary>
+    ''' <summary>The cashier's steps, through the example's day command.</summary>
     Private Shared Function PriceDay(ByVal s As rvSubjectListStructure, ByVal ymd As String, ByVal preCheckStart As Boolean, ByRef msg As String) As calculateDateRecord
-        Dim calc As New clsCalculate
-        Dim wjR As New wjtRecord, itR As New ittRecord, swR As New swRecord, adR As New calculateDateRecord
-        wjR.Initialize() : itR.Initialize() : swR.Initialize() : adR.Initialize()
-        Dim dbName As String = modCommon.WSREC.JinryoDir & "01"
-        calc.dllSetting(modCommon.myCon, modCommon.WSREC, modCommon.WorkRecords, False, False, False, False, False, False, True)
-        Assert.True(CBool(calc.injukReadFromChart(wjR, s.Chart, "04", ymd, False, "", False, "", "", "")))
-        If s.Weibgu = "1" Then Assert.True(calc.ibwonReadFromYmd(itR, s.Chart, "04", ymd, wjR.Jumin, wjR.Suname, "", False, s.Ibymd))
-        Dim sql As String = calc.jrQueryMaking("01", s.Weibgu, s.Chart, "04", "", ymd, ymd, dbName, "jinryo", itR.Kwamok, itR.Jaboyn, False, False)
-        adR.jrR = calc.jrReadFromRs(modCommon.My_SELECT(modCommon.myCon, sql, modCommon.WSREC.DBDir).Rows(0), wjR.Jumin, itR, False, dbName, "jr202406", New calculateDataSetRecord)
-        adR.kbysR = calc.kibonRead("01", ymd, "04", False, False, Nothing)
-        adR.hinfoR = calc.hospitalInfoRead("01", ymd)
-        calc.skReadFromTerm(adR.jsR, "01", s.Weibgu, s.Chart, "04", ymd, ymd, itR, swR, False, "", "", False, adR.jrR.Jinchal, "", "", "0")
-        calc.patientConditionCheck(adR, swR, wjR, itR, False, False)
-        calc.jyReadDate(adR, dbName, "jy202406", itR, False, False, "", False, "", "0")
-        Assert.True(calc.dateCalculate(adR, wjR, itR, False, preCheckStart, msg))
-        Return adR
+        Dim failed As String = ""
+        Dim days As List(Of calculateDateRecord) = ixdeRelExample.Program.PriceDay("01", s.Weibgu, s.Chart, "04", ymd, If(s.Weibgu = "1", s.Ibymd, ""), preCheckStart, msg, failed)
+        Assert.Equal("", failed)
+        Return days(0)
     End Function
 
     ''' <summary>Stores one case's rows (after removing every T1 row) and returns its claim subject.</summary>
