@@ -99,6 +99,8 @@ Public Class clsCalculateDetail
 
         End If
 
+        rvcS.cdsR = calc.calculateDataSetSetting(rvcS.rvslS.Saup, rvcS.rvslS.Weibgu, rvcS.rvslS.Chart, rvcS.itR.Ibymd, rvcS.rvslS.Symd, rvcS.rvslS.Eymd, rvcS.rvslS.Hanbang)
+
         '------------------------------------------------------------------------------
         '입원이면 기간별 상병내역 찾는다.
         '------------------------------------------------------------------------------
