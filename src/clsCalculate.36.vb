@@ -91,7 +91,7 @@ Partial Public Class clsCalculate
                     ysVale = RoundD(adR.kbysR.KiYs(64) * 0.7, 2, False, "")
                     sGbn = "9" & Mid(sGbn, 2, 2)
                 End If
-            ElseIf Trim(adR.jrR.Yuhyung) = "08" And (Trim(adR.jrR.Yuhyung) = "04" And (Trim(adR.jrR.Gongsang) = "1" Or Trim(adR.jrR.Gongsang) = "8" Or Trim(adR.jrR.Gongsang) = "9")) Then
+            ElseIf Trim(adR.jrR.Yuhyung) = "08" Or (Trim(adR.jrR.Yuhyung) = "04" And (Trim(adR.jrR.Gongsang) = "1" Or Trim(adR.jrR.Gongsang) = "8" Or Trim(adR.jrR.Gongsang) = "9")) Then
                 If itR.Ibwonilsu < 51 Then
                     ysVale = adR.kbysR.KiYs(64)
                 ElseIf itR.Ibwonilsu < 151 Then

@@ -118,7 +118,7 @@ Partial Public Class clsCalculate
                 totR.dietPercent = kbysR.KiYs(197) / 100
                 totR.dietGPercent = kbysR.KiYs(214) / 100
             End If
-            totR.bonPercent = kbysR.KiYs(110) / 100
+            totR.bonPercent = kbysR.KiYs(197) / 100
             totR.ctPercent = totR.bonPercent
             totR.ackGubun = "0" + Format(totR.bonPercent * 100, "00")
         ElseIf VB.Trim$(Ymd) >= "20090701" And VB.UCase(swR.Sw3) = "S" Then

@@ -38,7 +38,7 @@ Partial Public Class clsCalculate
                         If Trim$(.jrR.Weibgu) = "2" Then
                             Call jinchalSaturdayCodeInsertH(adR, .jrR.Chojae)
                         Else
-                            Call jinchalSaturdayCodeInsertH(adR, .jrR.Chojae)
+                            Call jinchalSaturdayCodeInsertH(adR, itR.Chojae)
                         End If
                     End If
                 End If

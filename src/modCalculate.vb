@@ -1108,7 +1108,6 @@ Module modCalculate
         ReDim Preserve rvpS(0)
 
         For i = 1 To UBound(kbR)
-            j = 0
 
             For k = 1 To UBound(jyR)
                 If kbR(i).Gyobu = jyR(k).Gyobu Then
