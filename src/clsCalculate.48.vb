@@ -45,7 +45,7 @@ Partial Public Class clsCalculate
 
             WInpSw = hinfoR.nurseCheck2
 
-            If Trim(W_InpSw) = "6" And Trim(hinfoR.nurseCheck2) = "1" Then
+            If Trim(W_InpSw) = "8" And Trim(hinfoR.nurseCheck2) = "1" Then
                 WInpSw = "0"
             End If
 

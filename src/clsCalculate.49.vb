@@ -92,7 +92,7 @@ Partial Public Class clsCalculate
                     End If
                 ElseIf Trim(itR.Ibymd) = Trim(adR.jrR.Ymd) And (Trim(itR.Ibtime) <> "" And Trim(itR.Ibtime) < "0601") And ibwonAdd = True Then
                     sCode = adR.adrgCode
-                    sNai = "2" + Mid(sNai, 2, 2)
+                    sNai = "1" + Mid(sNai, 2, 2)
                     If myVal(sNai) > 0 Then sCode = Left(sCode, 5) + Left(sNai, 3)
                     If Trim(adR.jrR.Ymd) >= "20080101" Then
                         isAdded = ysAdd(sCode, adR.jrR, jyR, False, 0, "000", 0, 0, ityuhCode, itR.dpCode, False, "0", "", itR.Jinchal, True, 0, False, False, Nothing, 0, False, "", "", "", "", "", "", "")

@@ -154,7 +154,7 @@ Partial Public Class clsCalculate
                 ' Symd, and is set only if Symd itself is an isolation day.
                 If UCase(WorkRecords(Saup).kSetup4) = "Y" And Trim(Symd) >= "20240501" Then
                     itR.Isoilsu = 0
-                    If ISODaySeek(Saup, itR.Chart, itR.Yuhyung, Symd) Then
+                    If ISODaySeek(Saup, itR.Chart, itR.Yuhyung, Symd, tHanbang) Then
                         itR.Isoilsu = ISOIlsuSeek(itR, Symd, Saup, tHanbang)
                     End If
                 End If

@@ -390,7 +390,7 @@ Partial Public Class clsCalculate
         str += " AND jr_chart = '" & Chart & "' "
         str += " AND jr_yuhyung = '" & Yuhyung & "' "
         str += " AND jr_ymd = '" & Ymd & "' "
-        str += " AND jr_chojae IN ( '3', '4', '5', '6', '7', '8', 'B' ) "
+        str += " AND jr_chojae IN ( '3', '4', '5', '6', '7', '8', 'B', 'E' ) "
         dRs = dT.Select(str, " jr_chojae DESC ")
         If dRs.Count = 0 Then
             ibwonDateChojaeSeekDS = jrChojae
