@@ -230,7 +230,7 @@ Partial Public Class clsCalculate
                                bsh_bscode = row.bsh("bsh_bscode"),
                                bsh_etc1 = row.bsh("bsh_etc1"),
                                bsh_etc2 = row.bsh("bsh_etc2")
-                        Order By bsh_ymd
+                        Order By bsh_ymd Descending
         oDs = LINQToDataTable(FoundRows)
 
         ' Without matching rows, the incoming count is returned unchanged.

@@ -215,7 +215,7 @@ Partial Public Class clsCalculate
 
             End Select
 
-            yCode1 = Join(ojyR.Sanjung)
+            yCode1 = Join(ojyR.Sanjung, "")
             If Trim(Mid(yCode1, 6, 4)) = "000" Then yCode1 = Left(yCode1, 5)
 
             ' A bare five-character code keeps its price and takes the percentage. A longer code
