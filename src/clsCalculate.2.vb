@@ -370,7 +370,7 @@ Partial Public Class clsCalculate
                                     End Select
                                 End If
                             ElseIf UCase(.SpecialCode) >= "S001" And UCase(.SpecialCode) <= "S999" Then
-                                If Trim(vCode) = "" Then
+                                If Trim(vsCode) = "" Then
                                     vsCode = UCase(.SpecialCode)
                                 End If
                             Else
