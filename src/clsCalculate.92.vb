@@ -304,7 +304,7 @@ Partial Public Class clsCalculate
                         .bonPercent = adR.kbysR.KiYs(220) / 100
                     End If
                     '일당제에 대해서 입원식대 (전문병원에서 요양기관가산)
-                    .bonKumak = .bonKumak + ((.Sikdae - .gasanSikdae) * (adR.kbysR.KiYs(8) / 100))
+                    .bonKumak = .bonKumak + ((.Sikdae - .gasanKumak) * (adR.kbysR.KiYs(8) / 100))
                     If .coronaKumak > 0 Then
                         .bonKumak += .coronaKumak * 0.2
                     End If
