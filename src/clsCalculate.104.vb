@@ -87,7 +87,7 @@ Partial Public Class clsCalculate
 			totR.bonKumak = totR.bonKumak + totR.coronaKumak * 0.2
 		End If
 		
-		totR.dietBon = RoundD((totR.sikDae - totR.gasanSikdae) * (kbysR.KiYs(8) / 100), 0, True, "") + totR.chunaBonKumak
+		totR.dietBon = RoundD((totR.sikDae - totR.gasanSikdae) * (kbysR.KiYs(8) / 100), 0, True, "")
 		totR.dietChung = totR.sikDae - totR.dietBon
 		totR.dietPercent = kbysR.KiYs(8) / 100
 		totR.dietGPercent = 0
@@ -212,7 +212,7 @@ Partial Public Class clsCalculate
 		
 		totR.dmdKumak = 0
 		totR.jangKumak = 0
-		totR.chungKumak = totR.chongKumak
+		totR.chungKumak = totR.chongKumak - totR.bonKumak
 		totR.bChungKumak = 0
 		totR.hyBonKumak = 0
 		totR.bonPercent = 0

@@ -292,7 +292,7 @@ Partial Public Class clsCalculate
                 Dim bsGubun As String
                 ' Only the first matching row is used. The ByRef outputs change only when a row
                 ' matches.
-                dr = bs.Select(strFilter, "")
+                dr = bs.Select(strFilter, " bs_symd DESC ")
                 If dr.Count = 0 Then
                     bsGubunSeekDS = "0"
                 Else
