@@ -1,0 +1,57 @@
+Imports ixdeRel
+Imports ixdeRelStructure.clsCalculateStructure
+Imports pelnodexModCommon
+
+''' <summary>
+''' Rules of the parts the jobs read through: resident numbers stored encrypted or plain, and the
+''' herbal prescription price. The rows are the tests' own: charts T4..., prescription code T4HERB.
+''' </summary>
+Public Class PartTests
+
+    ' Patient 8506152345674 (born 15 June 1985, a valid check digit) stored encrypted (enctype 1, in
+    ' the form Encryptsql writes: HEX(AES_ENCRYPT(number, EncKey))) or plain: read on 20240610
+    ' without messages, both give the plain number, no error codes and the age 38 (the birthday
+    ' not yet reached).
+    <Theory>
+    <InlineData("T4E01", "1")>
+    <InlineData("T4P01", "")>
+    Public Sub ResidentNumberIsReadEncryptedOrPlain(ByVal chart As String, ByVal encType As String)
+        Db.Setup()
+        Db.Exec("DELETE FROM cs2002.wj WHERE wj_chart LIKE 'T4%'")
+        Db.Exec("DELETE FROM cs2002.bh WHERE bh_chart LIKE 'T4%'")
+        Db.Exec("INSERT INTO cs2002.wj (wj_chart, wj_suname, wj_jumin, wj_enctype) VALUES (@p0, @p1, IF(@p3 = '1', HEX(AES_ENCRYPT(@p2, @p4)), @p2), @p3)",
+                chart, "Test " & chart, "8506152345674", encType, modCommon.WSREC.EncKey)
+        Db.Exec("INSERT INTO cs2002.bh (bh_chart, bh_chymd, bh_yuhyung, bh_piboname, bh_jungno) VALUES (@p0, '20240101', '04', @p1, '12345678901')", chart, "Test " & chart)
+        Assert.Equal(encType = "1", CStr(Db.Scalar("SELECT wj_jumin FROM cs2002.wj WHERE wj_chart = @p0", chart)) <> "8506152345674")
+        Dim calc As New clsCalculate
+        calc.dllSetting(modCommon.myCon, modCommon.WSREC, modCommon.WorkRecords, False, False, False, False, False, False, True)
+        Dim wjR As New wjtRecord, errorCodes As String = "x"
+        wjR.Initialize()
+        Assert.Equal("True", calc.injukReadFromChart(wjR, chart, "04", "20240610", True, errorCodes, False, "", "", ""))
+        Assert.Equal({"8506152345674", "038", ""}, {wjR.Jumin, modCommon.NaiGaesan("20240610", wjR.Jumin), errorCodes})
+    End Sub
+
+    ' Lines "amount:danga:gagam" priced on 20240610, each amount x danga x 2 rounded to the won:
+    ' 3 x 100 + 1.5 x 33.3 = 600 + 100 = 700 under the price in force (2000, from 20240101; the
+    ' older 3000 and the later 500 not); 10 x 100 + 2 x 50 = 2200 capped at 2000; Gagam O and p
+    ' lines subtracted, 1000 - 100 - 200 = 700; Gubun 03 has no price.
+    <Theory>
+    <InlineData("01", "3:100:|1.5:33.3:", 700.0)>
+    <InlineData("01", "10:100:|2:50:", 2000.0)>
+    <InlineData("02", "5:100:|1:50:O|1:100:p", 700.0)>
+    <InlineData("03", "3:100:", 0.0)>
+    Public Sub HerbalPriceAddsLinesUpToThePrescriptionPrice(ByVal gubun As String, ByVal lines As String, ByVal expected As Double)
+        Db.Setup()
+        Db.Exec("DELETE FROM cs2002.herbspres WHERE pres_code LIKE 'T4%'")
+        Db.Exec("INSERT INTO cs2002.herbspres (pres_code, pres_ymd, pres_danga) VALUES ('T4HERB', '20230101', 3000), ('T4HERB', '20240101', 2000), ('T4HERB', '20240701', 500)")
+        Dim rx As New HerbsRxModel With {.Code = "T4HERB", .Gubun = gubun}
+        For Each l In lines.Split("|"c)
+            Dim p As String() = l.Split(":"c)
+            rx.Rxls.Add(New HerbsRxlModel With {.Amount = Val(p(0)), .Danga = Val(p(1)), .Gagam = p(2)})
+        Next
+        Dim calc As New clsCalculate
+        calc.dllSetting(modCommon.myCon, modCommon.WSREC, modCommon.WorkRecords, True, False, False, False, False, False, True)
+        Assert.Equal(expected, calc.herbsDangaCalculate(rx, "20240610"))
+    End Sub
+
+End Class
