@@ -1118,7 +1118,7 @@ CREATE TABLE IF NOT EXISTS detaildiseaselist (
 -- ---------------------------------------------------------------- per-month layouts
 -- Kinds passed to TableExist/TableCreate: jinryo and hjinryo (jr visits, jy and ji orders,
 -- kb prescriptions, js diagnoses, jc references), chung and hchung (the same with a c prefix,
--- read when Setup4 is "Y"), and review (rvtr, rvpr: one table per year).
+-- read when Setup4 is "Y"), review (rvtr, rvpr: one table per year) and cs2002 (ch, hch).
 CREATE DATABASE IF NOT EXISTS layout CHARACTER SET utf8mb4 COLLATE utf8mb4_general_ci;
 USE layout;
 
@@ -1434,6 +1434,21 @@ CREATE TABLE IF NOT EXISTS hchung_cjr LIKE jinryo_jr;
 CREATE TABLE IF NOT EXISTS hchung_cjy LIKE jinryo_jy;
 CREATE TABLE IF NOT EXISTS hchung_cjs LIKE jinryo_js;
 CREATE TABLE IF NOT EXISTS hchung_cjc LIKE jinryo_jc;
+-- monthly charge rows in the base database (kind cs2002): ch<yyyymm> Western, hch<yyyymm>
+-- Oriental medicine; JiwonIltoSeek takes ch_haesu off the daily dose of a split-dose line.
+CREATE TABLE IF NOT EXISTS cs2002_ch (
+  ch_saup VARCHAR(100) NOT NULL DEFAULT '',
+  ch_weibgu VARCHAR(100) NOT NULL DEFAULT '',
+  ch_chart VARCHAR(100) NOT NULL DEFAULT '',
+  ch_yuhyung VARCHAR(100) NOT NULL DEFAULT '',
+  ch_jinchal VARCHAR(100) NOT NULL DEFAULT '',
+  ch_ymd VARCHAR(100) NOT NULL DEFAULT '',
+  ch_yscode VARCHAR(100) NOT NULL DEFAULT '',
+  ch_ilto DOUBLE NOT NULL DEFAULT 0,
+  ch_haesu DOUBLE NOT NULL DEFAULT 0,
+  ch_dc VARCHAR(100) NOT NULL DEFAULT ''
+);
+CREATE TABLE IF NOT EXISTS cs2002_hch LIKE cs2002_ch;
 CREATE TABLE IF NOT EXISTS review_rvtr (
   rt_auto INT NOT NULL AUTO_INCREMENT,
   rt_allkumak DOUBLE NOT NULL DEFAULT 0,

@@ -181,9 +181,7 @@ Public Module modCommon
     ' before it: bs_gubun fills Gubun.
     Private Sub MapColumns(ByVal t As Type)
         If Not t.IsClass OrElse t Is GetType(String) OrElse t Is GetType(Object) Then Exit Sub
-        SyncLock mappedTypes
-            If Not mappedTypes.Add(t) Then Exit Sub
-        End SyncLock
+        If Not mappedTypes.Add(t) Then Exit Sub
         SqlMapper.SetTypeMap(t, New CustomPropertyTypeMap(t, AddressOf ColumnProperty))
     End Sub
 

@@ -174,8 +174,8 @@ Partial Public Class clsCalculate
         If adR.jrR.Toyak = 1 Then Exit Sub
         ' Continue only for Gubun "2" on the discharge day, with a discharge time, and when
         ' admission and discharge are on different days.
-        If Trim$(itR.Gubun) <> "2" OrElse Trim$(adR.jrR.Ymd) <> Trim$(itR.Teymd) OrElse
-            Trim$(itR.Ibymd) = Trim$(itR.Teymd) OrElse Trim$(itR.Tetime) = "" Then Exit Sub
+        If Not (Trim$(itR.Gubun) <> "2" OrElse Trim$(adR.jrR.Ymd) <> Trim$(itR.Teymd) OrElse
+            Trim$(itR.Ibymd) = Trim$(itR.Teymd) OrElse Trim$(itR.Tetime) = "") Then Exit Sub
 
         Call ByungsilSeek(itR.Bscode, adR.jrR.Ymd, is1, is2, is3, bForm)
 

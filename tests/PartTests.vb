@@ -3,8 +3,9 @@ Imports ixdeRelStructure.clsCalculateStructure
 Imports pelnodexModCommon
 
 ''' <summary>
-''' Rules of the parts the jobs read through: resident numbers stored encrypted or plain, and the
-''' herbal prescription price. The rows are the tests' own: charts T4..., prescription code T4HERB.
+''' Rules of the parts the jobs read through: resident numbers stored encrypted or plain, the
+''' herbal prescription price, the split-dose daily dose from the month's charge table and the
+''' upgraded room fee of a stay. The rows are the tests' own: charts T4..., codes T4....
 ''' </summary>
 Public Class PartTests
 
@@ -52,6 +53,51 @@ Public Class PartTests
         Dim calc As New clsCalculate
         calc.dllSetting(modCommon.myCon, modCommon.WSREC, modCommon.WorkRecords, True, False, False, False, False, False, True)
         Assert.Equal(expected, calc.herbsDangaCalculate(rx, "20240610"))
+    End Sub
+
+    ' A month's charge table made from its layout (kind cs2002): the row of a split-dose line with
+    ' daily dose 3 gives 1 back (ch_haesu), so the dose counts 2; a cancelled row (ch_dc 1) or
+    ' another dose matches none and keeps the dose.
+    <Theory>
+    <InlineData(False, "ch202406")>
+    <InlineData(True, "hch202406")>
+    Public Sub SplitDoseTakesOffWhatTheMonthTableGivesBack(ByVal hanbang As Boolean, ByVal table As String)
+        Db.Setup()
+        modCommon.TableCreate(modCommon.myCon, "cs2002", "cs2002", table)
+        Db.Exec("DELETE FROM cs2002." & table & " WHERE ch_chart LIKE 'T4%'")
+        Db.Exec("INSERT INTO cs2002." & table & " (ch_saup, ch_weibgu, ch_chart, ch_yuhyung, ch_jinchal, ch_ymd, ch_yscode, ch_ilto, ch_haesu, ch_dc) VALUES " &
+                "('01', '2', 'T4C01', '04', 'T4', '20240610', 'T4DRUG', 3, 1, ''), ('01', '2', 'T4C01', '04', 'T4', '20240611', 'T4DRUG', 3, 1, '1')")
+        Dim calc As New clsCalculate
+        calc.dllSetting(modCommon.myCon, modCommon.WSREC, modCommon.WorkRecords, hanbang, False, False, False, False, False, True)
+        Dim jrR As New jrRecord
+        jrR.Initialize()
+        jrR.Saup = "01" : jrR.Weibgu = "2" : jrR.Chart = "T4C01" : jrR.Yuhyung = "04"
+        Assert.Equal({2.0, 3.0, 4.0}, {calc.JiwonIltoSeek(jrR, "20240610", "T4DRUG", 3, "T4", hanbang),
+                                       calc.JiwonIltoSeek(jrR, "20240611", "T4DRUG", 3, "T4", hanbang),
+                                       calc.JiwonIltoSeek(jrR, "20240610", "T4DRUG", 4, "T4", hanbang)})
+    End Sub
+
+    ' A stay from 20240610 to 20240614 in room T4B0001 (grade 1, fee T4ROOM): the fee is added on
+    ' every day, and on the discharge day too when no discharge time is set or the stay is one
+    ' day; not on the discharge day of a longer stay with a discharge time (Gubun 2).
+    <Theory>
+    <InlineData("20240612", "20240610", "1000", 1)>
+    <InlineData("20240614", "20240610", "", 1)>
+    <InlineData("20240614", "20240614", "1000", 1)>
+    <InlineData("20240614", "20240610", "1000", 0)>
+    Public Sub UpgradedRoomFeeSkipsTheTimedDischargeDay(ByVal ymd As String, ByVal ibymd As String, ByVal tetime As String, ByVal added As Integer)
+        Db.Setup()
+        Db.Exec("REPLACE INTO cs2002.bs (bs_dong, bs_sil, bs_symd, bs_eymd, bs_gubun, bs_yscode) VALUES ('T4B', '0001', '20240101', '99991231', '1', 'T4ROOM')")
+        Db.Exec("REPLACE INTO cs2002.ys (ys_code, ys_hmcode, ys_yakgu) VALUES ('T4ROOM', '0210', '1')")
+        Db.Exec("REPLACE INTO cs2002.jk (jk_code, jk_ymd, jk_ycode, jk_kormyung, jk_bodanga, jk_ildanga, jk_jbdanga, jk_bogasan) VALUES ('T4ROOM', '20240101', 'T4ROOM', 'T4ROOM', 500, 500, 500, '1')")
+        Dim calc As New clsCalculate
+        calc.dllSetting(modCommon.myCon, modCommon.WSREC, modCommon.WorkRecords, False, False, False, False, False, False, True)
+        Dim adR As New calculateDateRecord, itR As New ittRecord
+        adR.Initialize() : itR.Initialize()
+        adR.jrR.Saup = "01" : adR.jrR.Weibgu = "1" : adR.jrR.Chart = "T4I01" : adR.jrR.Yuhyung = "04" : adR.jrR.Ymd = ymd
+        itR.Gubun = "2" : itR.Ibymd = ibymd : itR.Teymd = "20240614" : itR.Tetime = tetime : itR.Bscode = "T4B0001"
+        calc.bigupIbwonAutoAdd(adR, itR)
+        Assert.Equal(added, adR.jyR.Skip(1).Count(Function(j) j.ysCode = "T4ROOM"))
     End Sub
 
 End Class
