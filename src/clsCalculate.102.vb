@@ -115,7 +115,7 @@ Partial Public Class clsCalculate
                 End If
                 '-----------------
             End If
-        ElseIf (Trim(Jongbl) = "4" Or Trim(Jongbl) = "5" Or Trim(Jongbl) = "6" Or Jongbl = "9") Then
+        ElseIf (Trim(Jongbl) = "4" Or Trim(Jongbl) = "5" Or Trim(Jongbl) = "6" Or Trim(Jongbl) = "9") Then
             ' For example, a total of 50000 with traffic 10000 at KiYs(5) = 30 gives 40000 × 0.3 =
             ' 12000.
             If UCase(swR.Sw51) = "Y" And totR.trafficKumak > 0 Then
