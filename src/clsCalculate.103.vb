@@ -119,7 +119,7 @@ Partial Public Class clsCalculate
                 totR.bonKumak = totR.bonKumak + totR.coronaKumak * 0.2    '코로나 환자 관리비 본인부담 20%
             End If
 
-        ElseIf Trim(Jongbl) = "4" Or Trim(Jongbl) = "5" Or Trim(Jongbl) = "6" Or Jongbl = "9" Then
+        ElseIf Trim(Jongbl) = "4" Or Trim(Jongbl) = "5" Or Trim(Jongbl) = "6" Or Trim(Jongbl) = "9" Then
             If UCase(swR.Sw51) = "Y" And totR.trafficKumak > 0 Then
                 ' The traffic amount is left out of the percentage base only when Sw51 is "Y".
                 totR.bonKumak = (totR.chongKumak - totR.trafficKumak) * (kbysR.KiYs(5) / 100)
@@ -241,7 +241,7 @@ Partial Public Class clsCalculate
                     totR.ctPercent = totR.bonPercent
                     totR.ackGubun = "0" & Format(totR.bonPercent * 100, "00")
                 ElseIf UCase(swR.Gajungyn) = "Y" Then           ''	자동차의료비 적용대상
-                    totR.bonKumak = totR.chongKumak * (kbysR.KiYs(10) / 100)
+                    totR.bonKumak = (totR.chongKumak - totR.npInjKumak) * (kbysR.KiYs(10) / 100)
                     totR.hyBonKumak = totR.hyChongKumak * (kbysR.KiYs(10) / 100)
                     oJy = "1"
                     totR.bonPercent = kbysR.KiYs(10) / 100
