@@ -235,10 +235,10 @@ Partial Public Class clsCalculate
                     If DrJipGuk > 0 Then
                         DrTotal = DrgTotal1 - DrJipGuk
                         If DrTotal < 0 Then
-                            If totR.admbonKumak >= DrTotal Then
+                            If totR.admbonKumak >= -DrTotal Then
                                 totR.dmdKumak = totR.admdmdKumak
                             Else
-                                totR.dmdKumak = totR.admdmdKumak - (DrTotal - totR.admbonKumak)
+                                totR.dmdKumak = totR.admdmdKumak - (-DrTotal - totR.admbonKumak)
                             End If
                         Else
                             totR.dmdKumak = totR.admdmdKumak
