@@ -19,7 +19,7 @@ Partial Public Class clsCalculate
                 sntR.Ib2.bigupKumak = totR.ib2Kumak
             Case 3 ' 투약및조제료
                 ' Toyak1 gets the Kumak1 amounts and Toyak2 the Kumak2 amounts of the same row.
-                hmKumakSeek(sntR.bonIndex, hkR, Inx, sntR.Toyak1, "1", totR.bonPercent, hbonKumak:=totR.toyakBon, hchungKumak:=totR.toyakChung, dmCode2:=0, dmCode1:=0, Yuhyung:=Yuhyung)
+                hmKumakSeek(sntR.bonIndex, hkR, Inx, sntR.Toyak1, "1", totR.bonPercent, hbonKumak:=totR.toyakBon, hchungKumak:=totR.toyakChung, dmCode2:=0, dmCode1:=0, Yuhyung:=Yuhyung, Sw26:=Sw26)
                 hmKumakSeek(sntR.bonIndex, hkR, Inx, sntR.Toyak2, "2", totR.bonPercent, dmCode2:=0, Yuhyung:=Yuhyung)
             Case 4
                 ' Column 8 alone goes to Jaeryo and hSisul takes the other nine, so each column
