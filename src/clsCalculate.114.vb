@@ -245,7 +245,7 @@ Partial Public Class clsCalculate
                     ' Dates are compared as strings, so this order is chronological only for digit
                     ' dates of equal width, such as yyyyMMdd. A blank date on the entry always
                     ' takes the new one.
-                    If Trim(trR(i).Fymd) = "" Or Trim(trR(i).Fymd) > Trim(otrR.Fymd) Then
+                    If Trim(trR(i).Fymd) = "" Or (Trim(otrR.Fymd) <> "" And Trim(trR(i).Fymd) > Trim(otrR.Fymd)) Then
                         trR(i).Fymd = Trim(otrR.Fymd)
                     End If
                     If Trim(trR(i).Lymd) = "" Or Trim(trR(i).Lymd) < Trim(otrR.Lymd) Then
@@ -268,7 +268,7 @@ Partial Public Class clsCalculate
                     trR(i).chungKumak = trR(i).chungKumak + otrR.chungKumak
                     trR(i).allKumak = trR(i).allKumak + otrR.allKumak
                     trR(i).bigupKumak = trR(i).bigupKumak + otrR.bigupKumak
-                    If Trim(trR(i).Fymd) = "" Or Trim(trR(i).Fymd) > Trim(otrR.Fymd) Then
+                    If Trim(trR(i).Fymd) = "" Or (Trim(otrR.Fymd) <> "" And Trim(trR(i).Fymd) > Trim(otrR.Fymd)) Then
                         trR(i).Fymd = Trim(otrR.Fymd)
                     End If
                     If Trim(trR(i).Lymd) = "" Or Trim(trR(i).Lymd) < Trim(otrR.Lymd) Then
@@ -291,7 +291,7 @@ Partial Public Class clsCalculate
                     trR(i).chungKumak = trR(i).chungKumak + otrR.chungKumak
                     trR(i).allKumak = trR(i).allKumak + otrR.allKumak
                     trR(i).bigupKumak = trR(i).bigupKumak + otrR.bigupKumak
-                    If Trim(trR(i).Fymd) = "" Or Trim(trR(i).Fymd) > Trim(otrR.Fymd) Then
+                    If Trim(trR(i).Fymd) = "" Or (Trim(otrR.Fymd) <> "" And Trim(trR(i).Fymd) > Trim(otrR.Fymd)) Then
                         trR(i).Fymd = Trim(otrR.Fymd)
                     End If
                     If Trim(trR(i).Lymd) = "" Or Trim(trR(i).Lymd) < Trim(otrR.Lymd) Then
