@@ -83,8 +83,8 @@ Partial Public Class clsCalculate
         totR.toyakChung += ototR.toyakChung
         totR.dietBon += ototR.dietBon
         totR.dietChung += ototR.dietChung
-        totR.dietPercent += ototR.dietPercent
-        totR.dietGPercent += ototR.dietGPercent
+        totR.dietPercent = ototR.dietPercent
+        totR.dietGPercent = ototR.dietGPercent
         ' From here on, the flags, rates and codes are overwritten, not summed. After a join, totR
         ' carries the last merged record's settings, while the amount fields keep accumulating.
         totR.bonGubun = ototR.bonGubun
