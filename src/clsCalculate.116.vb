@@ -116,11 +116,13 @@ Partial Public Class clsCalculate
             ChDir(Trim(WSREC.Setup105))
 
             ' Shell returns without waiting for the program to finish. The loop keeps rereading
-            ' the output until its first line is non-blank, and any read error ends the lookup
-            ' with "".
-            Call Shell("ltcdrg.exe", AppWinStyle.Hide)
+            ' the output until its first line is non-blank or the program has ended, and any read
+            ' error ends the lookup with "".
+            Dim LtcPid As Integer = Shell("ltcdrg.exe", AppWinStyle.Hide)
+            Dim LtcDone As Boolean
             WData = ""
             Do While Trim(WData) = ""
+                LtcDone = Not LtcRunning(LtcPid)
                 Try
                     Dim sr As New IO.StreamReader(OutFName)
                     WData = sr.ReadLine()
@@ -130,6 +132,7 @@ Partial Public Class clsCalculate
                     LTCDRGSeek = ""
                     Exit Function
                 End Try
+                If LtcDone Then Exit Do
             Loop
 
             If Trim(WData) = "" Then
@@ -191,6 +194,16 @@ Partial Public Class clsCalculate
 ExitLine:
         LTCDRGSeek = RetStr
 
+    End Function
+
+    Private Function LtcRunning(ByVal pid As Integer) As Boolean
+        Try
+            Using p As Process = Process.GetProcessById(pid)
+                Return Not p.HasExited
+            End Using
+        Catch ex As Exception
+            Return False
+        End Try
     End Function
 
     ''' <summary>
