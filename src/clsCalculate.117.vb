@@ -21,8 +21,8 @@ Partial Public Class clsCalculate
         Dim strSkcode As String
         errorCodes = ""
 
-        If Trim(itR.Jaboyn) = "3" AndAlso UCase(itR.vCode) = "Z002" Or UCase(itR.vCode) = "Z007" Or
-            UCase(itR.vCode) = "Z008" Or UCase(itR.vCode) = "Z009" Then
+        If Trim(itR.Jaboyn) = "3" AndAlso (UCase(itR.vCode) = "Z002" Or UCase(itR.vCode) = "Z007" Or
+            UCase(itR.vCode) = "Z008" Or UCase(itR.vCode) = "Z009") Then
             trustDiseaseRead = False
             Exit Function
         End If
