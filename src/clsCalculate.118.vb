@@ -296,7 +296,7 @@ Partial Public Class clsCalculate
                     jyR.rIlto = jyR.Ilto
                     jyR.bIlto = "1"
                     jyR.rIlto = "1"
-                    jyR.Jy27 = Mid(Trim(ROW("ys_etc3") & ""), 6, 1)
+                    jyR.Jy27 = Trim(Mid(ROW("ys_etc3") & "", 6, 1))
                     jyR.Jy28 = Trim(ROW("ys_etc2") & "")
                     jyR.Jy29 = Trim(ROW("jk_ymd") & "")
                     jyR.TewonYak = "0"
@@ -304,7 +304,7 @@ Partial Public Class clsCalculate
                     ' This and the flags below are normalized to "1" or "0".
                     If Trim(jyR.Jy34) <> "1" Then jyR.Jy34 = "0"
 
-                    jyR.Jy36 = Mid(Trim(ROW("ys_etc3") & ""), 10, 1)
+                    jyR.Jy36 = Trim(Mid(ROW("ys_etc3") & "", 10, 1))
                     jyR.Jy37 = Trim(ROW("jk_etc3") & "")
                     If Trim(jyR.Jy37) <> "1" Then jyR.Jy37 = "0"
                     jyR.npNot = Trim(ROW("npnot") & "")
