@@ -82,8 +82,7 @@ Partial Public Class clsCalculate
                                 If UCase(WSREC.Local) <> "M" And Trim(jrR.Ymd) >= "20131001" And (Weekday(CDate(Format(myVal(jrR.Ymd), "0000-00-00"))) = 7 And
                                     (Trim(jrR.Weibgu) = "2" And (Trim(jrR.Chojae) = "1" Or Trim(jrR.Chojae) = "2" Or UCase(jrR.Chojae) = "F"))) Then
                                     '-- 공휴일 가산율 적용
-                                    bon = RoundD(bon * (pkbysR.KiYs(5) / 100), 2, False, "")
-                                    pswR.satKumak += jumsuDangGaesan(jrR.Ymd, bon, pkbysR.KiYs(31), "0")
+                                    pswR.satKumak += jumsuDangGaesan(jrR.Ymd, RoundD(bon * (pkbysR.KiYs(5) / 100), 2, False, ""), pkbysR.KiYs(31), "0")
                                 End If
                             End If
 
