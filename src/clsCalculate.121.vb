@@ -196,9 +196,9 @@ Partial Public Class clsCalculate
             ElseIf pswR.jojeIlsu = 0 And (pswR.jusaIlsu > 0 Or pswR.oiyogilsu > 0 Or pswR.packIlsu > 0) Then
                 vnTmp = pkbysR.KiYs(30)
             End If
-        End If
 
-        pswR.mediKeepFee = jumsuDangGaesan(Ymd, vnTmp, pkbysR.KiYs(31), "0")
+            pswR.mediKeepFee = jumsuDangGaesan(Ymd, vnTmp, pkbysR.KiYs(31), "0")
+        End If
 
     End Sub
 
