@@ -399,7 +399,14 @@ Partial Public Class clsCalculate
         Dim tempDt As DataTable = Nothing
         Dim opString As String = jrTableUnion(Saup, Weibgu, Chart, Symd, Eymd, tHanbang, checkTrue)
 
-        tempDt = My_SELECT(myCon, opString, WSREC.DBDir)
+        If opString = "" Then
+            tempDt = New DataTable
+            For Each colName As String In {"jr_auto", "jr_saup", "jr_weibgu", "jr_chart", "jr_yuhyung", "jr_jinchal", "jr_ymd", "jr_chojae"}
+                tempDt.Columns.Add(colName)
+            Next
+        Else
+            tempDt = My_SELECT(myCon, opString, WSREC.DBDir)
+        End If
         tempDt.TableName = "jr"
         ' Only the columns selected in jrTableUnion exist here, and every key column must be among
         ' them.
@@ -451,7 +458,14 @@ Partial Public Class clsCalculate
                                       Optional checkTrue As Boolean = False) As DataSet
         Dim tempDt As DataTable = Nothing
         Dim opString As String = jcTableUnion(Saup, Weibgu, Chart, Symd, Eymd, tHanbang, checkTrue)
-        tempDt = My_SELECT(myCon, opString, WSREC.DBDir)
+        If opString = "" Then
+            tempDt = New DataTable
+            For Each colName As String In {"jc_chart", "jc_yuhyung", "jc_jinchal", "jc_saup", "jc_weibgu", "jc_ymd", "jc_dup"}
+                tempDt.Columns.Add(colName)
+            Next
+        Else
+            tempDt = My_SELECT(myCon, opString, WSREC.DBDir)
+        End If
         tempDt.TableName = "jc"
         tempDt.PrimaryKey = {tempDt.Columns("jc_chart"), tempDt.Columns("jc_yuhyung"),
                              tempDt.Columns("jc_jinchal"), tempDt.Columns("jc_saup"), tempDt.Columns("jc_weibgu"),
