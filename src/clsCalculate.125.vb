@@ -34,7 +34,7 @@ Partial Public Class clsCalculate
          Dim row As DataRow = tbl.NewRow()
          For Each pi As System.Reflection.PropertyInfo In props
             Dim v As Object = pi.GetValue(itm, Nothing)
-            row(pi.Name) = v
+            row(pi.Name) = If(v Is Nothing, DBNull.Value, v)
          Next
          tbl.Rows.Add(row)
       Next
