@@ -270,6 +270,7 @@ Partial Public Class clsCalculate
 
             tDr = tDt.Rows(0)
             itR = ittReadFromRs(tDr, Jumin, Suname, "", checkTrue)
+            ibwonReadFromIbymd = True
 
             tDt.Dispose() : tDt = Nothing
 
@@ -341,7 +342,7 @@ Partial Public Class clsCalculate
             End If
 
 
-            Return True
+            Return ibwonReadFromIbymd
         Catch ex As Exception
             ErrLog2(ex.Message, True)
             Return False
