@@ -279,14 +279,12 @@ beginning:
                 .Bohoon = Trim(dt.Rows(0)("ys_bohoon") & "")
                 .Jinchal = Trim(dt.Rows(0)("ys_jinchal") & "")
                 .notJumsu = Trim(dt.Rows(0)("ys_notjumsu") & "")
-                ' These conversions have no numeric check, so a blank or non-numeric value throws.
-                ' The catch below then returns the record filled only up to this point, with
-                ' ReadResult already set to "".
-                .maxIlto = CDbl(Trim(dt.Rows(0)("ys_maxilto") & ""))
-                .childIlto1 = CDbl(dt.Rows(0)("ys_childilto1"))
-                .childIlto2 = CDbl(dt.Rows(0)("ys_childilto2"))
-                .childIlto3 = CDbl(dt.Rows(0)("ys_childilto3"))
-                .childIlto4 = CDbl(dt.Rows(0)("ys_childilto4"))
+                ' A blank or non-numeric value falls back to 0 for these limits.
+                .maxIlto = myVal(dt.Rows(0)("ys_maxilto") & "")
+                .childIlto1 = myVal(dt.Rows(0)("ys_childilto1") & "")
+                .childIlto2 = myVal(dt.Rows(0)("ys_childilto2") & "")
+                .childIlto3 = myVal(dt.Rows(0)("ys_childilto3") & "")
+                .childIlto4 = myVal(dt.Rows(0)("ys_childilto4") & "")
                 .subChk = Trim(dt.Rows(0)("ys_subchk") & "")
                 .Basis = Trim(dt.Rows(0)("ys_basis") & "")
                 .Wys7 = Trim(dt.Rows(0)("ys_etc2") & "") '용법코드와 복용코드
@@ -300,7 +298,7 @@ beginning:
                 End If
                 .Etc9 = Trim(dt.Rows(0)("ys_etc9") & "") '사용자를 위한 메모
                 .notPayAdd = Trim(dt.Rows(0)("ys_etc16") & "") '가산 적용안함 코드
-                If Not Trim(.notPayAdd) = "1" Then .notPayAdd = "1"
+                If Not Trim(.notPayAdd) = "1" Then .notPayAdd = "0"
                 ' Mid is 1-based, so these read single characters 4, 6 and 8 of ys_etc3. A shorter
                 ' string yields "".
                 .Wys10 = Mid(Trim(dt.Rows(0)("ys_etc3") & ""), 4, 1) '공단 강박등 사용불가처방
