@@ -29,9 +29,9 @@ Partial Public Class clsCalculate
             ' jk_ymd. For example, "20140401" >= "20140331" holds only because both have eight
             ' digits.
             qry = qry & " AND jk_ymd <= '" & Replace(Replace(Ymd, "\", "\\"), "'", "''") & "' "
-            ' An empty ys_jungji means the code is not stopped. Otherwise the stop date must fall
-            ' after Ymd.
-            qry = qry & " AND ( ys_jungji = '' Or ys_jungji > '" & Replace(Replace(Ymd, "\", "\\"), "'", "''") & "' ) "
+            ' An empty or all-zero ys_jungji means the code is not stopped. Otherwise the stop date
+            ' must fall after Ymd.
+            qry = qry & " AND ( ys_jungji = '' Or ys_jungji = '00000000' Or ys_jungji > '" & Replace(Replace(Ymd, "\", "\\"), "'", "''") & "' ) "
             ' Newest effective price first. Only Rows(0) is read below, so older price rows are
             ' ignored.
             qry = qry & " ORDER BY jk_ymd DESC "
@@ -351,9 +351,9 @@ Partial Public Class clsCalculate
             result.notSelect = Trim(row.Rows(0).Item("ys_etc11") & "")
 
             result.notPayAdd = Trim(row.Rows(0).Item("ys_etc16") & "")
-            ' Every value, including empty, ends as "1".
+            ' Any value other than "1", including empty, ends as "0".
             If Trim(result.notPayAdd) <> "1" Then
-                result.notPayAdd = "1"
+                result.notPayAdd = "0"
             End If
             ' Empty or non-numeric text gives 0.
             Dim dblSoato As String = Trim(row.Rows(0).Item("ys_etc22") & "")
