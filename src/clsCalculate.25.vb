@@ -269,6 +269,8 @@ Partial Public Class clsCalculate
 			Dim n As Integer = UBound(adR.jyR) + 1
 			ReDim Preserve adR.jyR(n)
 			adR.jyR(n) = ojyR
+			ReDim adR.jyR(n).Sanjung(UBound(ojyR.Sanjung))
+			Array.Copy(ojyR.Sanjung, adR.jyR(n).Sanjung, ojyR.Sanjung.Length)
 			With adR.jyR(n)
 				For i = 1 To 9
 					.Sanjung(i) = Sanjung(i)
