@@ -279,7 +279,7 @@ Partial Public Class clsCalculate
     End Function
 
 
-    Private Function bsGubunSeekDS(baseDS As DataSet, Ward As String, Room As String, Ymd As String, Optional ByRef bsYewe As String = "0", Optional ByRef deferBed As String = "0", Optional notDeferBed As String = "0", Optional bsType As String = "") As String
+    Private Function bsGubunSeekDS(baseDS As DataSet, Ward As String, Room As String, Ymd As String, Optional ByRef bsYewe As String = "0", Optional ByRef deferBed As String = "0", Optional notDeferBed As String = "0", Optional ByRef bsType As String = "") As String
         bsGubunSeekDS = "0"
         With baseDS
             Dim bs = baseDS.Tables("bs")
