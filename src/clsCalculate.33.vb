@@ -745,7 +745,7 @@ Partial Public Class clsCalculate
                     End If
                 ElseIf UCase(WorkRecords(adR.jrR.Saup).kSetup10) <> "M" AndAlso Trim(adR.jrR.Ymd) >= "20200201" AndAlso Trim(adR.jrR.Weibgu) = "2" Then
                     If Trim(adR.jrR.Yuhyung) = "04" Or Trim(adR.jrR.Yuhyung) = "05" Then
-                        If s10IsYes Or s35IsYes Then
+                        If s10IsYes Or (s35IsYes And Trim(adR.jrR.Ymd) < "20241129") Then
                             .일차의료방문진료시범사업 = "Y"
                         End If
                     End If
