@@ -358,7 +358,7 @@ Partial Public Class clsCalculate
                 jyDT = Nothing
 
             Catch Ex As Exception
-
+                ErrLog2(Ex.Message, False)
             End Try
 
             wMonth += 1
