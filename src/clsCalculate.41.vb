@@ -138,7 +138,7 @@ Partial Public Class clsCalculate
                         End If
 
                     Case "2"
-                        If Trim(adR.jsR(1).Kwamok) = "" Then
+                        If UBound(adR.jsR) < 1 OrElse Trim(adR.jsR(1).Kwamok) = "" Then
                             adR.tKwamok = Trim(adR.jrR.IKwamok)
                         Else
                             adR.tKwamok = Trim(adR.jsR(1).Kwamok)
@@ -377,7 +377,7 @@ Partial Public Class clsCalculate
                                 ' Grade replaces the last digit of the base code. For example,
                                 ' "AJ060" with icuDoctors "2" gives "AJ062". Grades outside "1" to
                                 ' "4" add no code.
-                                sIcuCode = Left(sIcuCode, 4) & sICU
+                                sIcuCode = Left(sIcuCode, 4) & Trim(sICU)
                                 If Trim(sIcuCode) <> "" Then LDRGAddedCode(adR, sIcuCode, False)
                         End Select
 
