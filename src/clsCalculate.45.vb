@@ -360,8 +360,8 @@ JinChalCode20101001Exit:
                         End Select
                         ' This expects 8 characters: positions 1–6 are kept, the 7th becomes 5 and
                         ' the 8th is kept. Example: AA154102 becomes AA154152. A shorter code
-                        ' loses its tail, so "AA250" becomes "AA2505".
-                        wKaCode = Left(wKaCode, 6) & "5" & Mid(wKaCode, 8, 1)
+                        ' is left as it is, so "AA250" stays "AA250".
+                        If Len(wKaCode) >= 8 Then wKaCode = Left(wKaCode, 6) & "5" & Mid(wKaCode, 8, 1)
                     Else
                         ' Without Ghyn, only judgements 3–6 and G get a 1 in the 7th position, so
                         ' AA154003 becomes AA154013. Judgements 1, 2 and F keep their code.
