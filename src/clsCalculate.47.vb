@@ -268,7 +268,7 @@ Partial Public Class clsCalculate
 												Tstr = "ZZZ99065" : ysBonin = adR.kbysR.KiYs(65)
 											End If
 											
-											If Trim(adR.jrR.Ymd) >= "20040801" And UCase(WorkRecords(adR.jrR.Saup).kSetup4) = "Y" And Trim(adR.jrR.Yuhyung) <= "05" Then
+											If Trim(adR.jrR.Ymd) >= "20040801" And UCase(Trim(WorkRecords(adR.jrR.Saup).kSetup4)) = "Y" And Trim(adR.jrR.Yuhyung) <= "05" Then
 												' From 20050701, It5 = "1" with It6 "0" or "3" is
 												' exempt from the long-stay reduction.
 												If Not (Trim(adR.jrR.Ymd) >= "20050701" And Trim(itR.It5) = "1" And (Trim(itR.It6) = "0" Or Trim(itR.It6) = "3")) Then
