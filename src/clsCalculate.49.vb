@@ -231,7 +231,7 @@ Partial Public Class clsCalculate
                         If Trim(adR.hinfoR.wdrgCheck1) = "1" Then
                             sCode = Left(sCode, 4) + "1" '행정수가적용
                         End If
-                        Dim chojae As String = UCase(adR.jrR.Chojae)
+                        Dim chojae As String = UCase(Trim(adR.jrR.Chojae))
                         If chojae = "7" Then
                             sCode = Left(sCode, 3) + "09" '외래당일
                             ' The outpatient same-day case counts a wDRG day but takes no
