@@ -281,6 +281,8 @@ Partial Public Class clsCalculate
                     Case Else
                         Exit Function
                 End Select
+            Else
+                Exit Function
             End If
         End If
 
