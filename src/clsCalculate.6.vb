@@ -67,9 +67,8 @@ Partial Public Class clsCalculate
                         ibwonIlsuCalculateDS = False
                         Exit Function
                     End If
-                    ' Only an end date later than Symd is clamped. An end date equal to Symd is
-                    ' kept.
-                    If Trim(Seymd) > Trim(Symd) Then
+                    ' An end date on or after Symd is clamped to the day before Symd.
+                    If Trim(Seymd) >= Trim(Symd) Then
                         '----- 150701 종료일이 계산종료일보다 큰 경우가 많아 조건절 추가함....
                         Seymd = Format(DateAdd(DateInterval.Day, -1, Sd), "yyyyMMdd")
                     End If
@@ -204,6 +203,7 @@ Partial Public Class clsCalculate
 
             jinryoTermCalculateDS = Total
         Catch ex As Exception
+            ErrLog2(ex.Message, True)
             jinryoTermCalculateDS = 0
         End Try
     End Function
