@@ -131,9 +131,9 @@ Partial Public Class clsCalculate
                                 Select Case Trim(grade)
                                     Case "4", "5"
                                         Dim sub1 As String
-                                        ' In this band the "M" setting picks 53, so the order
-                                        ' differs from the bands above.
-                                        sub1 = If(UCase(WorkRecords(CInt(adR.jrR.Saup)).kSetup10) = "M", "53", "57") '20230209 1개월 초과 입원 환자
+                                        ' In this band the "M" setting picks 57, so the order
+                                        ' matches the bands above.
+                                        sub1 = If(UCase(WorkRecords(CInt(adR.jrR.Saup)).kSetup10) = "M", "57", "53") '20230209 1개월 초과 입원 환자
                                         sqlStr = "AR" & sub1 & grade
                                     Case Else
                                         sqlStr = "AR33" & grade
