@@ -42,7 +42,7 @@ Partial Public Class clsCalculate
                 If Trim(itR.Ibymd) <> "" Then Ssymd = itR.Ibymd
             End If
 
-            If Trim(itR.itTeymd) <> "" Then Seymd = itR.Teymd
+            If Trim(itR.Teymd) <> "" Then Seymd = itR.Teymd
             If Trim(Seymd) > Trim(Eymd) Then Seymd = Eymd
         End If
 
