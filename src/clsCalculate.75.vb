@@ -209,7 +209,7 @@ Partial Public Class clsCalculate
                     End If
                 End If
             Case "50" '정액수술
-                If Trim(adR.jrR.Ymd) < "20140801" AndAlso Trim(CStr(iAmt)) = "1" Then
+                If Trim(adR.jrR.Ymd) < "20140801" Then
                     If Trim(adR.swR.Ghyn) = "Y" Then
                         If UCase(ojyR.ghChk) = "Y" Then
                             ojyR.Sanjung(7) = "5"
