@@ -108,7 +108,7 @@ Partial Public Class clsCalculate
                                     End Select
 
                                     '산정특례가 없는경우 
-                                    vTmp = Join(.Sanjung, " ")
+                                    vTmp = Join(.Sanjung, "")
                                     If (Trim(Mid(vTmp, 6, 4)) = "000") Then
                                         vTmp = Left(vTmp, 5)
                                     End If
