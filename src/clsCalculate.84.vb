@@ -15,7 +15,7 @@ Partial Public Class clsCalculate
 
         ' And binds tighter than Or, so the empty dCode requirement applies only to mCode 21.
         ' Codes matched by xrayExCodeExist skip every adjustment below.
-        If xrayExCodeExist(ojyR.yCode) = False AndAlso (Trim(ojyR.mCode) = 11 Or Trim(ojyR.mCode) = 21 And Trim(ojyR.dCode) = "" Or
+        If xrayExCodeExist(ojyR.yCode) = False AndAlso (Trim(ojyR.mCode) = "11" Or Trim(ojyR.mCode) = "21" And Trim(ojyR.dCode) = "" Or
                 (Trim(ojyR.mCode) = "12" Or Trim(ojyR.mCode) = "13" Or Trim(ojyR.mCode) = "14")) Then
 
             enderr2 = 0
