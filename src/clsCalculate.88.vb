@@ -134,7 +134,7 @@ Partial Public Class clsCalculate
         If Trim(Ymd) >= "20130701" And Trim(drgR.drgGasan1) = "1" Then         '2013년07월01일 변경사항
             Select Case UCase(Left(yCode, 4))
                 Case "N045", "N046", "N047", "N048"
-                    If Trim(WSREC.Local) = "M" Then
+                    If UCase(WSREC.Local) = "M" Then
                         drgR.b_Jumsu = drgR.a_Jumsu3
                     Else
                         drgR.b_Jumsu = drgR.a_Jumsu4
