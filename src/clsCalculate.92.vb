@@ -438,6 +438,7 @@ Partial Public Class clsCalculate
                 .ctPercent = .bonPercent
             ElseIf UCase(adR.swR.Sw37) = "Y" Then
                 If CStr(Trim(adR.jrR.Ymd)) >= "20250101" Then
+                    .bonKumak = .bonKumak + ((.Sikdae) * (adR.kbysR.KiYs(219) / 100))
                     If .coronaKumak > 0 Then
                         .bonKumak += .coronaKumak * 0.2
                     End If
@@ -504,7 +505,7 @@ Partial Public Class clsCalculate
                 If .coronaKumak > 0 Then
                     .bonKumak += .coronaKumak * 0.2
                 End If
-                .bonPercent = (adR.kbysR.KiYs(219) / 100)
+                .bonPercent = (adR.kbysR.KiYs(197) / 100)
                 .ctPercent = .bonPercent
             ElseIf CStr(Trim(adR.jrR.Ymd)) >= "20090701" And UCase(adR.swR.Sw3) = "S" Then
                 .bonKumak = .bonKumak + (.drKumak * (adR.kbysR.KiYs(68) / 100)) +
