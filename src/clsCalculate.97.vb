@@ -136,9 +136,9 @@ Exit_add_bon:
                 totR.bonKumak = totR.bonKumak + totR.resClinicKumak * 0.1
             End If
 
-            ' oJy is reset to "2" for every visit in this date range. Only the branches below
-            ' change it.
-            oJy = "2"
+            ' oJy is reset to "2" here, except for Chojae "D" from 2008-07, which keeps "3". Only
+            ' the branches below change it.
+            If Not (Trim(Ymd) >= "20080701" And Trim(Chojae) = "D") Then oJy = "2"
             ' When Sahoiyn is "Y", every support category is skipped. Otherwise the first matching
             ' ElseIf wins, so the order sets the priority. For example, Sw6 "S" outranks Nai 1.
             If Trim(swR.Sahoiyn) <> "Y" Then
