@@ -110,6 +110,7 @@ Partial Public Class clsCalculate
                 totR.bonKumak = totR.bonKumak + (totR.chongKumak * (kbysR.KiYs(197) / 100))
                 totR.bonPercent = kbysR.KiYs(197) / 100
                 totR.ctPercent = totR.bonPercent
+                oJy = "5"
                 totR.ackGubun = "0" & Format((totR.bonPercent * 100), "00")
             ElseIf Trim$(Ymd) >= "20090701" And UCase$(swR.Sw3) = "S" Then
                 Select Case UCase$(swR.Sw8)
