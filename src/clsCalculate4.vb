@@ -532,6 +532,10 @@ Partial Public Class clsCalculate
                 End If
             Next j
         Next i
+
+        If snTatalAdd Then
+            snSubRecordMerge(hkR, sntR, totR, Yuhyung, Sw26)
+        End If
     End Sub
 
 End Class
