@@ -152,7 +152,7 @@ Partial Public Class clsCalculate
                         totR.psyBonKumak = totR.psyChongKumak * (0.2 * (kbysR.KiYs(217) / 100))
                         totR.jaeryoBon = modCommon.RoundD(totR.jaeryoKumak * (kbysR.KiYs(262) * (kbysR.KiYs(217) / 100) / 100), 0, True, "")
                         totR.toyakBon = modCommon.RoundD(totR.yeweYakKumak * (kbysR.KiYs(198) * (kbysR.KiYs(217) / 100) / 100), 0, True, "")
-                        totR.requestKumak = totR.requestKumak * (0.3 * (kbysR.KiYs(217) / 100))
+                        totR.requestBonKumak = totR.requestKumak * (0.3 * (kbysR.KiYs(217) / 100))
                         totR.bonPercent = kbysR.KiYs(3) * (kbysR.KiYs(217) / 100) / 100
                         totR.ctPercent = totR.bonPercent
                     Else
@@ -161,7 +161,7 @@ Partial Public Class clsCalculate
                         totR.psyBonKumak = totR.psyChongKumak * 0.2
                         totR.jaeryoBon = modCommon.RoundD(totR.jaeryoKumak * (kbysR.KiYs(262) / 100), 0, True, "")
                         totR.toyakBon = modCommon.RoundD(totR.yeweYakKumak * (kbysR.KiYs(198) / 100), 0, True, "")
-                        totR.requestKumak = totR.requestKumak * 0.3
+                        totR.requestBonKumak = totR.requestKumak * 0.3
                         totR.bonPercent = kbysR.KiYs(3) / 100
                         totR.ctPercent = totR.bonPercent
                     End If
