@@ -40,7 +40,7 @@ beginning:
                 ' Dates are compared as text, which orders correctly only for fixed-width yyyyMMdd
                 ' strings. Ymd must follow that form here and in the cut-off checks below.
                 sql = sql & " AND jk_ymd <= '" & MySql.Data.MySqlClient.MySqlHelper.EscapeString(Ymd & "") & "' "
-                sql = sql & " AND ( ys_jungji = '' Or ys_jungji > '" & MySql.Data.MySqlClient.MySqlHelper.EscapeString(Ymd & "") & "' ) "
+                sql = sql & " AND ( ys_jungji = '' Or ys_jungji = '00000000' Or ys_jungji > '" & MySql.Data.MySqlClient.MySqlHelper.EscapeString(Ymd & "") & "' ) "
                 ' Newest first, so row 0 is the latest price row effective on or before Ymd. Older
                 ' rows for the same code are ignored.
                 sql = sql & " ORDER BY jk_ymd DESC "
