@@ -87,7 +87,7 @@ Partial Public Class clsCalculate
                                     Case "W" : ojyR.Sanjung(8) = "1"
                                 End Select
 
-                                yCode1 = Join(ojyR.Sanjung)
+                                yCode1 = Join(ojyR.Sanjung, "")
                                 ' When the surcharge digits are all zero, the code is reduced to
                                 ' its five-character base.
                                 If Trim(Mid(yCode1, 6, 4)) = "000" Then yCode1 = Left(yCode1, 5)
