@@ -35,13 +35,11 @@ Partial Public Class clsCalculate
                 If UCase(Trim(pswR.Ghyn)) = "Y" Then
                     vnTmp = RoundD(vnTmp * (1 + pkbysR.KiYs(5) / 100), 2, False, "")
                 ElseIf UCase(WSREC.Local) <> "M" And Trim(Ymd) >= "20131001" And Weekday(Format(myVal(Ymd), "0000-00-00")) = vbSaturday And Trim(Weibgu) = "2" And (Trim(Chojae) = "1" Or Trim(Chojae) = "2" Or UCase(Chojae) = "F") Then
-                    ' The factor is KiYs(5)/100 without the 1, so vnTmp keeps only the Saturday
-                    ' share. With 1000 and KiYs(5) = 30 it becomes 300, and that share alone is
-                    ' converted, added to satKumak and added to the fee below.
-                    vnTmp = RoundD(vnTmp * (pkbysR.KiYs(5) / 100), 2, False, "")
+                    ' Only the Saturday share, KiYs(5) percent of the base (300 for 1000 at 30), goes
+                    ' to satKumak. The fee below keeps the base.
                     ' satKumak is only ever added to here, so it sums over each block of each call
                     ' until something else resets it.
-                    pswR.satKumak += jumsuDangGaesan(Ymd, vnTmp, pkbysR.KiYs(31), "0")
+                    pswR.satKumak += jumsuDangGaesan(Ymd, RoundD(vnTmp * (pkbysR.KiYs(5) / 100), 2, False, ""), pkbysR.KiYs(31), "0")
                 End If
         End Select
 
@@ -68,8 +66,7 @@ Partial Public Class clsCalculate
                 If UCase(Trim(pswR.Ghyn)) = "Y" Then
                     vnTmp = RoundD(vnTmp * (1 + pkbysR.KiYs(5) / 100), 2, False, "")
                 ElseIf UCase(WSREC.Local) <> "M" And Trim(Ymd) >= "20131001" And Weekday(Format(myVal(Ymd), "0000-00-00")) = vbSaturday And Trim(Weibgu) = "2" And (Trim(Chojae) = "1" Or Trim(Chojae) = "2" Or UCase(Chojae) = "F") Then
-                    vnTmp = RoundD(vnTmp * (pkbysR.KiYs(5) / 100), 2, False, "")
-                    pswR.satKumak += jumsuDangGaesan(Ymd, vnTmp, pkbysR.KiYs(31), "0")
+                    pswR.satKumak += jumsuDangGaesan(Ymd, RoundD(vnTmp * (pkbysR.KiYs(5) / 100), 2, False, ""), pkbysR.KiYs(31), "0")
                 End If
         End Select
 
@@ -319,8 +316,7 @@ Partial Public Class clsCalculate
                     If UCase(Trim(pswR.Ghyn)) = "Y" Then
                         vnTmp = RoundD(vnTmp * (1 + pkbysR.KiYs(5) / 100), 2, False, "")
                     ElseIf UCase(WSREC.Local) <> "M" And Trim(Ymd) >= "20131001" And Weekday(Format(myVal(Ymd), "0000-00-00")) = vbSaturday And Trim(Weibgu) = "2" And (Trim(Chojae) = "1" Or Trim(Chojae) = "2" Or UCase(Chojae) = "F") Then
-                        vnTmp = RoundD(vnTmp * (pkbysR.KiYs(5) / 100), 2, False, "")
-                        pswR.satKumak += jumsuDangGaesan(Ymd, vnTmp, pkbysR.KiYs(31), "0")
+                        pswR.satKumak += jumsuDangGaesan(Ymd, RoundD(vnTmp * (pkbysR.KiYs(5) / 100), 2, False, ""), pkbysR.KiYs(31), "0")
                     End If
             End Select
 
