@@ -301,14 +301,14 @@ beginning:
                 If Not Trim(.notPayAdd) = "1" Then .notPayAdd = "0"
                 ' Mid is 1-based, so these read single characters 4, 6 and 8 of ys_etc3. A shorter
                 ' string yields "".
-                .Wys10 = Mid(Trim(dt.Rows(0)("ys_etc3") & ""), 4, 1) '공단 강박등 사용불가처방
-                .Gongsang = Mid(Trim(dt.Rows(0)("ys_etc3") & ""), 6, 1) '공상여부
+                .Wys10 = Trim(Mid(dt.Rows(0)("ys_etc3") & "", 4, 1)) '공단 강박등 사용불가처방
+                .Gongsang = Trim(Mid(dt.Rows(0)("ys_etc3") & "", 6, 1)) '공상여부
                 ' Gongsang and onlyMedicalJumsu are normalized to "1" or "0", while Wys10 keeps
                 ' the raw character.
                 If Not Trim(.Gongsang) = "1" Then
                     .Gongsang = "0"
                 End If
-                .onlyMedicalJumsu = Mid(Trim(dt.Rows(0)("ys_etc3") & ""), 8, 1) '의료원전산에서 입력가능한 수가(의무기록사, 원무과 입력불가)
+                .onlyMedicalJumsu = Trim(Mid(dt.Rows(0)("ys_etc3") & "", 8, 1)) '의료원전산에서 입력가능한 수가(의무기록사, 원무과 입력불가)
                 If Not Trim(.onlyMedicalJumsu) = "1" Then
                     .onlyMedicalJumsu = "0"
                 End If

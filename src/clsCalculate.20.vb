@@ -282,33 +282,33 @@ Partial Public Class clsCalculate
             ' ys_etc3 is a positional flag string, one character per flag. Mid past the end
             ' returns "", so a short string leaves later flags empty. For example, "1" gives
             ' notLDRG "1" and Bigup "".
-            result.notLDRG = Microsoft.VisualBasic.Left(Trim(row.Rows(0).Item("ys_etc3") & ""), 1)
-            result.Bigup = Microsoft.VisualBasic.Mid(Trim(row.Rows(0).Item("ys_etc3") & ""), 2, 1)
-            result.Bohoon = Microsoft.VisualBasic.Mid(Trim(row.Rows(0).Item("ys_etc3") & ""), 3, 1)
-            result.Wys4 = Microsoft.VisualBasic.Mid(Trim(row.Rows(0).Item("ys_etc3") & ""), 4, 1)
-            result.Wys5 = Microsoft.VisualBasic.Mid(Trim(row.Rows(0).Item("ys_etc3") & ""), 5, 1)
-            result.Wys10 = Microsoft.VisualBasic.Mid(Trim(row.Rows(0).Item("ys_etc3") & ""), 10, 1)
-            result.Wys11 = Microsoft.VisualBasic.Mid(Trim(row.Rows(0).Item("ys_etc3") & ""), 11, 1)
-            result.Gongsang = Microsoft.VisualBasic.Mid(Trim(row.Rows(0).Item("ys_etc3") & ""), 12, 1)
+            result.notLDRG = Trim(Microsoft.VisualBasic.Left(row.Rows(0).Item("ys_etc3") & "", 1))
+            result.Bigup = Trim(Microsoft.VisualBasic.Mid(row.Rows(0).Item("ys_etc3") & "", 2, 1))
+            result.Bohoon = Trim(Microsoft.VisualBasic.Mid(row.Rows(0).Item("ys_etc3") & "", 3, 1))
+            result.Wys4 = Trim(Microsoft.VisualBasic.Mid(row.Rows(0).Item("ys_etc3") & "", 4, 1))
+            result.Wys5 = Trim(Microsoft.VisualBasic.Mid(row.Rows(0).Item("ys_etc3") & "", 5, 1))
+            result.Wys10 = Trim(Microsoft.VisualBasic.Mid(row.Rows(0).Item("ys_etc3") & "", 10, 1))
+            result.Wys11 = Trim(Microsoft.VisualBasic.Mid(row.Rows(0).Item("ys_etc3") & "", 11, 1))
+            result.Gongsang = Trim(Microsoft.VisualBasic.Mid(row.Rows(0).Item("ys_etc3") & "", 12, 1))
             ' Positions 12 to 15 and 18 are forced to "1" or "0". The other positions keep their
             ' raw character or "".
             If Trim(result.Gongsang) <> "1" Then
                 result.Gongsang = "0"
             End If
-            result.npNot = Microsoft.VisualBasic.Mid(Trim(row.Rows(0).Item("ys_etc3") & ""), 13, 1)
+            result.npNot = Trim(Microsoft.VisualBasic.Mid(row.Rows(0).Item("ys_etc3") & "", 13, 1))
             If Trim(result.npNot) <> "1" Then
                 result.npNot = "0"
             End If
-            result.hemoNot = Microsoft.VisualBasic.Mid(Trim(row.Rows(0).Item("ys_etc3") & ""), 14, 1)
+            result.hemoNot = Trim(Microsoft.VisualBasic.Mid(row.Rows(0).Item("ys_etc3") & "", 14, 1))
             If Trim(result.hemoNot) <> "1" Then
                 result.hemoNot = "0"
             End If
-            result.overNot = Microsoft.VisualBasic.Mid(Trim(row.Rows(0).Item("ys_etc3") & ""), 15, 1)
+            result.overNot = Trim(Microsoft.VisualBasic.Mid(row.Rows(0).Item("ys_etc3") & "", 15, 1))
             If Trim(result.overNot) <> "1" Then
                 result.overNot = "0"
             End If
 
-            result.onlyMedicalJumsu = Microsoft.VisualBasic.Mid(Trim(row.Rows(0).Item("ys_etc3") & ""), 18, 1)
+            result.onlyMedicalJumsu = Trim(Microsoft.VisualBasic.Mid(row.Rows(0).Item("ys_etc3") & "", 18, 1))
             If Trim(result.onlyMedicalJumsu) <> "1" Then
                 result.onlyMedicalJumsu = "0"
             End If
@@ -322,7 +322,7 @@ Partial Public Class clsCalculate
             If Trim(result.Wys2) < "01" Then
                 result.Wys2 = ""
             End If
-            result.Wys7 = Microsoft.VisualBasic.Mid(Trim(row.Rows(0).Item("ys_etc3") & ""), 6, 1)
+            result.Wys7 = Trim(Microsoft.VisualBasic.Mid(row.Rows(0).Item("ys_etc3") & "", 6, 1))
             result.Wys8 = Trim(row.Rows(0).Item("jk_etc2") & "")
             result.Wys9 = Trim(row.Rows(0).Item("jk_etc3") & "")
             result.Wys12 = Trim(row.Rows(0).Item("ys_etc2") & "")

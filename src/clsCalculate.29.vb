@@ -871,7 +871,7 @@ Partial Public Class clsCalculate
                     .Bs = Trim(rs1DtRow("jy_bs") & "")                  '
                     .bIlto = rs1DtRow("jy_bilto")                       '
                     .rIlto = rs1DtRow("jy_rilto")                       '
-                    .Jy27 = Mid(Trim(rs1DtRow("ys_etc3") & ""), 6, 1)        'u100
+                    .Jy27 = Trim(Mid(rs1DtRow("ys_etc3") & "", 6, 1))        'u100
                     .Jy28 = Trim(rs1DtRow("ys_etc2") & "")                    '금지용법                       '1108181 관절
                     .Jy29 = Trim(rs1DtRow("jk_ymd") & "")                     '수가버전                       '111 4,24
                     .TewonYak = Trim(rs1DtRow("jy_tewonyak") & "")              '특원약품
@@ -879,7 +879,7 @@ Partial Public Class clsCalculate
                     .Jy34 = Trim(rs1DtRow("jk_etc2") & "")                    '용법 대코드                     '1108181
                     If Trim(.Jy34) <> "1" Then .Jy34 = "0"              '2011.08.18
 
-                    .Jy36 = Mid(Trim(rs1DtRow("ys_etc3") & ""), 10, 1)    '고대가격적용(기본사항)                 '20140320
+                    .Jy36 = Trim(Mid(rs1DtRow("ys_etc3") & "", 10, 1))    '고대가격적용(기본사항)                 '20140320
                     .Jy37 = Trim(rs1DtRow("jk_etc3") & "")                  '202015.02.17
                     If Trim(.Jy37) <> "1" Then .Jy37 = "0"
                     .Gyobu = rs1DtRow("jy_gyobu")              '131030
@@ -986,7 +986,7 @@ Partial Public Class clsCalculate
 
                     .Jy18 = 0                                                     '의료보험공단단가
                     .Jy19 = 0                                                     '의료보험본인일부부담률
-                    .Jy21 = Mid(Trim(rs1DtRow("ys_etc3") & ""), 5, 1)             '수식유무           '희귀난치성   
+                    .Jy21 = Trim(Mid(rs1DtRow("ys_etc3") & "", 5, 1))             '수식유무           '희귀난치성   
 
                     .Jy22 = ""                                                    '수식내역
                     .Jy23 = 0                                                     '보험수가

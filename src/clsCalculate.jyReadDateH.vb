@@ -128,7 +128,7 @@ Partial Public Class clsCalculate
                     .Bigup = Trim(rs1DtRow("ys_bigup") & "")
                     .Bohoon = Trim(rs1DtRow("ys_bohoon") & "")
                     .maxIlto = myVal(rs1DtRow("ys_maxilto") & "")
-                    .onlyMedicalJumsu = Mid(Trim(rs1DtRow("ys_etc3") & ""), 8, 1)
+                    .onlyMedicalJumsu = Trim(Mid(rs1DtRow("ys_etc3") & "", 8, 1))
                     If Trim(.onlyMedicalJumsu) <> "1" Then .onlyMedicalJumsu = "0"
 
                     .Jy29 = Trim(rs1DtRow("jk_ymd") & "")
