@@ -113,13 +113,13 @@ Public Class RecordTests
     Public Sub FeeCodePriceOnDate()
         Dim calc As clsCalculate = Start()
         ' T2FEE1: procedure in points, repriced on 20230601; T2FEE2: drug in won; T2FEE3: procedure priced in won (notJumsu).
-        Db.Exec("REPLACE INTO cs2002.ys (ys_code, ys_hmcode, ys_yakgu, ys_etc4) VALUES ('T2FEE1', '0101', '1', ''), ('T2FEE2', '0301', '3', ''), ('T2FEE3', '0102', '1', '1')")
+        Db.Exec("REPLACE INTO cs2002.ys (ys_code, ys_hmcode, ys_yakgu, ys_etc4, ys_jungji) VALUES ('T2FEE1', '0101', '1', '', ''), ('T2FEE2', '0301', '3', '', '00000000'), ('T2FEE3', '0102', '1', '1', '')")
         Db.Exec("REPLACE INTO cs2002.jk (jk_code, jk_ymd, jk_ycode, jk_kormyung, jk_bodanga, jk_ildanga, jk_jbdanga, jk_bogasan) VALUES " &
                 "('T2FEE1', '20230101', 'T2FEE1', 'fee one', 100, 120, 130, '1'), ('T2FEE1', '20230601', 'T2FEE1', 'fee one', 150.25, 160, 170, '1'), " &
                 "('T2FEE2', '20230101', 'T2FEE2', 'drug two', 1234.5, 1234.5, 1234.5, '1'), ('T2FEE3', '20230101', 'T2FEE3', 'fee three', 1234.5, 1234.5, 1234.5, '')")
 
         Dim ys As wysRecord = calc.ysReadFromCode("T2FEE1", "20230515", "04")
-        Assert.Equal({"", "20230101", "01", "01", "1"}, {ys.ReadResult, ys.Ymd, ys.hCode, ys.mCode, ys.Yakgu})
+        Assert.Equal({"", "20230101", "01", "01", "1", "0"}, {ys.ReadResult, ys.Ymd, ys.hCode, ys.mCode, ys.Yakgu, ys.notPayAdd})
         Assert.Equal(100.0, ys.Danga)
         Assert.Equal(150.25, calc.ysReadFromCode("T2FEE1", "20230715", "04").Danga)
         Assert.Equal(170.0, calc.ysReadFromCode("T2FEE1", "20230715", "07").Danga)
@@ -177,6 +177,10 @@ Public Class RecordTests
         Assert.Equal({"20231211", ""}, {itB.Chungymd, errs})
         Assert.False(calc.ibwonReadFromIbymd(itB, "T2IB01", "04", "20231120", "20231212", "", "", , , True, errs))
         Assert.Equal("09", errs.Split("|"c)(0))
+        ' A period without an end date fails the check with code 27.
+        Admission("T2IB02", "20231120", {"20231120", ""})
+        Assert.False(calc.ibwonReadFromIbymd(itB, "T2IB02", "04", "20231120", "20231120", "", "", , , True, errs))
+        Assert.Equal("27", errs.Split("|"c)(0))
 
         Dim it As New itRecord
         Assert.True(calc.itReadFromChart(it, "T2IB01", "20231120"))
@@ -267,6 +271,7 @@ Public Class RecordTests
         Assert.Equal({"20091120", "20100101", "20100131", "20100210"}, days)
         ' No month of the period has a table.
         Assert.Equal("", calc.jrQueryMaking("01", "2", "T2JR01", "04", "", "20091201", "20091231", dbName, "jinryo", "", ""))
+        Assert.Empty(calc.calculateDataSetSetting("01", "2", "T2JR01", "", "20091201", "20091231").jinryoDS.Tables("jr").Rows)
     End Sub
 
 #Region "rows and records"

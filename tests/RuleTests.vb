@@ -63,16 +63,18 @@ Public Class RuleTests
     ' 1602, cut to the hundred won; Sw6 "S" takes 5%; from 65 years (here 72) the share is a flat
     ' 1000 up to 10000 won; Gongsang C pays none, medical aid kind 2 the flat 500 of slot 004; a drug given
     ' in the clinic (Wecode) or a procedure (Yakgu 1) is not the pharmacy's, which then charges nothing.
+    ' On Saturday 20221119 the fees keep their base and the share is the same.
     <Theory>
-    <InlineData("04", "", "8001011234560", "", "", "3", 1600.0)>
-    <InlineData("04", "", "8001011234560", "S", "", "3", 200.0)>
-    <InlineData("04", "", "5001011234567", "", "", "3", 1000.0)>
-    <InlineData("04", "C", "8001011234560", "", "", "3", 0.0)>
-    <InlineData("05", "", "8001011234560", "", "", "3", 500.0)>
-    <InlineData("04", "", "8001011234560", "", "1", "3", 0.0)>
-    <InlineData("04", "", "8001011234560", "", "", "1", 0.0)>
+    <InlineData("04", "", "8001011234560", "", "", "3", 1600.0, "20221116")>
+    <InlineData("04", "", "8001011234560", "", "", "3", 1600.0, "20221119")>
+    <InlineData("04", "", "8001011234560", "S", "", "3", 200.0, "20221116")>
+    <InlineData("04", "", "5001011234567", "", "", "3", 1000.0, "20221116")>
+    <InlineData("04", "C", "8001011234560", "", "", "3", 0.0, "20221116")>
+    <InlineData("05", "", "8001011234560", "", "", "3", 500.0, "20221116")>
+    <InlineData("04", "", "8001011234560", "", "1", "3", 0.0, "20221116")>
+    <InlineData("04", "", "8001011234560", "", "", "1", 0.0, "20221116")>
     Public Sub PharmacyFeeAndShare(ByVal yuhyung As String, ByVal gongsang As String, ByVal jumin As String, ByVal sw6 As String,
-                                   ByVal wecode As String, ByVal yakgu As String, ByVal expected As Double)
+                                   ByVal wecode As String, ByVal yakgu As String, ByVal expected As Double, ByVal ymd As String)
         Db.Setup()
         For Each slot In {({"002", 30.0}), ({"004", 500.0}), ({"007", 10.0}), ({"008", 5.0}), ({"009", 3.0}), ({"013", 25.0}), ({"030", 8.0}), ({"031", 90.0})}
             Db.Exec("REPLACE INTO cs2002.jk (jk_code, jk_ymd, jk_bodanga, jk_ildanga, jk_jbdanga) VALUES (@p0, '20221116', @p1, @p1, @p1)", "ZZZ90" & CStr(slot(0)), slot(1))
@@ -81,7 +83,7 @@ Public Class RuleTests
         calc.dllSetting(modCommon.myCon, modCommon.WSREC, modCommon.WorkRecords, False, False, False, False, False, False, True)
         Dim jrR As New jrRecord, wjR As New wjtRecord, swR As New swRecord
         jrR.Initialize() : wjR.Initialize() : swR.Initialize()
-        jrR.Saup = "01" : jrR.Weibgu = "2" : jrR.Chart = "T3P01" : jrR.Yuhyung = yuhyung : jrR.Ymd = "20221116" : jrR.Time = "1000"
+        jrR.Saup = "01" : jrR.Weibgu = "2" : jrR.Chart = "T3P01" : jrR.Yuhyung = yuhyung : jrR.Ymd = ymd : jrR.Time = "1000"
         jrR.Chojae = "1" : jrR.Gongsang = gongsang
         wjR.Jumin = jumin : wjR.Jongbl = If(yuhyung = "05", "2", "")
         swR.Sw6 = sw6
