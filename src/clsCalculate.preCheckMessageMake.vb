@@ -168,7 +168,7 @@ Partial Public Class clsCalculate
     ''' Turns Nothing into "" before escaping. The result is only valid inside a single-quoted SQL
     ''' literal.
     ''' </summary>
-#If False Then ' the same sqlEscape stands in clsCalculate.13.vb
+#If False Then ' the same sqlEscape stands in clsCalculate.ibwonReadFromIbymd.vb
     Private Shared Function sqlEscape(ByVal value As String) As String
         Return MySqlHelper.EscapeString(If(value, ""))
     End Function
