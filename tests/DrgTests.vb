@@ -3,7 +3,7 @@ Imports ixdeRelStructure.clsCalculateStructure
 Imports pelnodexModCommon
 
 ''' <summary>
-''' Job 3: a DRG stay priced for the cashier (dateCalculate with Sw1 "Y", through drgBonCalculate
+''' A DRG stay priced for the cashier (dateCalculate with Sw1 "Y", through drgBonCalculate
 ''' and drgCalculate20120701) and a long-term-care stay grouped through the pelnodexDRG stand-in
 ''' (LTCDRGSeek, reached from jinryoCalculateStart). Type 04 stays of charts T3D... and T3L... at
 ''' site 01 in March 2023, priced from RuleTests.StorePrices (20% inpatient share, slot 008).

@@ -3,8 +3,8 @@ Imports ixdeRelStructure.clsCalculateStructure
 Imports pelnodexModCommon
 
 ''' <summary>
-''' Job 1, a claim period priced and saved for review (clsCalculateDetail.jinryoCalculateStart), and
-''' job 2, one visit day priced for the cashier (clsCalculate.dateCalculate). The visits are the
+''' A claim period priced and saved for review (clsCalculateDetail.jinryoCalculateStart), and
+''' one visit day priced for the cashier (clsCalculate.dateCalculate). The visits are the
 ''' tests' own (charts T1..., site 01, June 2024, doctor T1); the shared price rows are REPLACEd
 ''' with the values the expected amounts are worked out from: 100 won a point, patient share 30%
 ''' outpatient and 20% inpatient.

@@ -3,12 +3,12 @@ Imports ixdeRelStructure.clsCalculateStructure
 Imports pelnodexModCommon
 
 ''' <summary>
-''' Issue 11, jobs 5 to 10: the records the program reads and merges around the day calculation.
+''' The records the program reads and merges around the day calculation.
 ''' Patient and visit rows use charts starting "T2" (site 01); shared base rows are REPLACEd.
 ''' </summary>
 Public Class RecordTests
 
-    ' Job 5: the data sets preloaded for a claim give what the direct reads give.
+    ' The data sets preloaded for a claim give what the direct reads give.
     <Fact>
     Public Sub DataSetReadsMatchDirectReads()
         Dim calc As clsCalculate = Start()
@@ -67,7 +67,7 @@ Public Class RecordTests
         Assert.Null(cds.jinryoDS)
     End Sub
 
-    ' Job 6: a saved claim statement read back by its key.
+    ' A saved claim statement read back by its key.
     <Fact>
     Public Sub SavedDetailReadBack()
         Dim calc As clsCalculate = Start()
@@ -108,7 +108,7 @@ Public Class RecordTests
         Assert.Equal(0, UBound(dclR))
     End Sub
 
-    ' Job 7: a fee code's price on a date, and the price in won at the point value.
+    ' A fee code's price on a date, and the price in won at the point value.
     <Fact>
     Public Sub FeeCodePriceOnDate()
         Dim calc As clsCalculate = Start()
@@ -149,7 +149,7 @@ Public Class RecordTests
         Next
     End Sub
 
-    ' Job 8: an admission found by chart, date and start, and its days counted.
+    ' An admission found by chart, date and start, and its days counted.
     <Fact>
     Public Sub AdmissionFoundAndDaysCounted()
         Dim calc As clsCalculate = Start()
@@ -202,7 +202,7 @@ Public Class RecordTests
         Assert.Equal({31.0, 1.0, 1.0}, {CDbl(itT.Ibwonilsu), itT.Icuilsu, itT.lastRoomIlsu})
     End Sub
 
-    ' Job 9: two days' results merged into the period's records.
+    ' Two days' results merged into the period's records.
     <Fact>
     Public Sub DaysMerged()
         Dim calc As clsCalculate = Start()
@@ -248,7 +248,7 @@ Public Class RecordTests
         Assert.Equal({4330.0, 1299, 3031}, {sntR.Toyak1.chongKumak, sntR.Toyak1.bonKumak, sntR.Toyak1.chungKumak})
     End Sub
 
-    ' Job 10: the visits query of a period across a year end, a month without a table left out.
+    ' The visits query of a period across a year end, a month without a table left out.
     <Fact>
     Public Sub VisitsQueryAcrossMonths()
         Dim calc As clsCalculate = Start()

@@ -3,7 +3,7 @@ Imports ixdeRelStructure.clsCalculateStructure
 Imports pelnodexModCommon
 
 ''' <summary>
-''' Job 4, the pharmacy fee (clsCalculate.phamCalculate), and the rules, branches and error paths the
+''' The pharmacy fee (clsCalculate.phamCalculate), and the rules, branches and error paths the
 ''' jobs rest on. The rows are the tests' own: charts T3..., doctors T3 and T3X, site 01, visits in
 ''' 2022 and 2023 priced from the rows StorePrices REPLACEs with a start of 20220701, before the
 ''' shared 2024 prices. DrgTests uses the same helpers.
