@@ -7,7 +7,7 @@ Partial Public Class clsCalculate
     ''' a blank Wecode.
     ''' </summary>
     Private Sub jusaCalculateCheck20160101(ByRef adR As clsCalculateStructure.calculateDateRecord, ByRef ojyR As clsCalculateStructure.jyRecord)
-        Dim aa2 As String
+        Dim jinStr As String
 
         Select Case UCase(ojyR.Gu)
             Case "2"
@@ -91,17 +91,17 @@ Partial Public Class clsCalculate
                                     If Trim(ojyR.Jy6) = "1" And Trim(ojyR.Jy37) = "1" Then
                                         ojyR.Sanjung(7) = "2"
                                     End If
-                                    aa2 = Join(ojyR.Sanjung, "")
+                                    jinStr = Join(ojyR.Sanjung, "")
                                     ' When the surcharge characters after the five-character base
                                     ' trim to "000", the code is cut back to the base. It is then
                                     ' not re-priced, so Danga keeps its value.
-                                    If Trim(Mid(aa2, 6, 4)) = "000" Then
-                                        aa2 = Left(aa2, 5)
+                                    If Trim(Mid(jinStr, 6, 4)) = "000" Then
+                                        jinStr = Left(jinStr, 5)
                                     End If
-                                    If Len(aa2) > 5 Then
+                                    If Len(jinStr) > 5 Then
                                         ' Looks up the price for the combined surcharge code. The
                                         ' current Danga is passed in with the other item fields.
-                                        ojyR.Danga = jkDangaSeek(aa2, adR.jrR.Ymd, adR.jrR.Yuhyung, ojyR.Gu, ojyR.Danga, ojyR.NotJumsu, ojyR.Myung, False, "", False, "", "1")
+                                        ojyR.Danga = jkDangaSeek(jinStr, adR.jrR.Ymd, adR.jrR.Yuhyung, ojyR.Gu, ojyR.Danga, ojyR.NotJumsu, ojyR.Myung, False, "", False, "", "1")
                                     End If
                             End Select
                     End Select
@@ -113,7 +113,7 @@ Partial Public Class clsCalculate
     ''' exit on a zero Ilto.
     ''' </summary>
     Private Sub jusaCalculateCheck20170701(ByRef adR As clsCalculateStructure.calculateDateRecord, ByRef ojyR As clsCalculateStructure.jyRecord)
-        Dim aa2 As String
+        Dim jinStr As String
 
         Select Case UCase(ojyR.Gu)
             Case "1"
@@ -207,12 +207,12 @@ Partial Public Class clsCalculate
                                     If Trim(ojyR.Jy6) = "1" And Trim(ojyR.Jy37) = "1" Then
                                         ojyR.Sanjung(7) = "2"
                                     End If
-                                    aa2 = Join(ojyR.Sanjung, "")
-                                    If Trim(Mid(aa2, 6, 4)) = "000" Then
-                                        aa2 = Left(aa2, 5)
+                                    jinStr = Join(ojyR.Sanjung, "")
+                                    If Trim(Mid(jinStr, 6, 4)) = "000" Then
+                                        jinStr = Left(jinStr, 5)
                                     End If
-                                    If Len(aa2) > 5 Then
-                                        ojyR.Danga = jkDangaSeek(aa2, adR.jrR.Ymd, adR.jrR.Yuhyung, ojyR.Gu, ojyR.Danga, ojyR.NotJumsu, ojyR.Myung, False, "", False, "", "1")
+                                    If Len(jinStr) > 5 Then
+                                        ojyR.Danga = jkDangaSeek(jinStr, adR.jrR.Ymd, adR.jrR.Yuhyung, ojyR.Gu, ojyR.Danga, ojyR.NotJumsu, ojyR.Myung, False, "", False, "", "1")
                                     End If
                             End Select
                     End Select

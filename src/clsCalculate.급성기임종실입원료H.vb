@@ -10,7 +10,7 @@ Partial Public Class clsCalculate
     Private Sub 요양병원임종실입원료H(ByRef adR As calculateDateRecord, ByRef itR As ittRecord, Optional ByRef ibwonAdd As Boolean = False)
 
         Dim adrgGroup As String
-        Dim bbbb As String = ""
+        Dim chbunho As String = ""
         Dim jyR2 As jyRecord = New jyRecord ' 다른줄만들기
 
         ' Times are four-digit HHMM strings compared as text, so they must be zero-padded. Leaving
@@ -22,7 +22,7 @@ Partial Public Class clsCalculate
 
         adrgGroup = LDRGGradeAdded(adR.hinfoR, "85300", adR.jrR.Ymd)
 
-        bbbb = "000"
+        chbunho = "000"
         Dim j As Integer
 
         If Trim(itR.Gubun) = "2" And Trim(itR.Teymd) = Trim(adR.jrR.Ymd) And Trim(itR.Tetime) >= "1800" Then
@@ -30,8 +30,8 @@ Partial Public Class clsCalculate
 
             ' "2" plus the last two characters of "000" gives "200", so a group such as 153S0 is
             ' sent as 153S0200, the variant for leaving after 18:00.
-            bbbb = "2" & Mid(bbbb, 2, 2)
-            If Val(bbbb) > 0 Then adrgGroup = Left(adrgGroup, 5) & Left(bbbb, 3)
+            chbunho = "2" & Mid(chbunho, 2, 2)
+            If Val(chbunho) > 0 Then adrgGroup = Left(adrgGroup, 5) & Left(chbunho, 3)
 
             If AddHanbangClaimItem(adrgGroup, adR.jrR, jyR2, False, 0, "000", 0, 0, "", itR.dpCode, False, "0", "", adR.jrR.Jinchal) Then
                 ' Appends one slot to adR.jyR. The array must already exist, because UBound fails
@@ -47,8 +47,8 @@ Partial Public Class clsCalculate
             If Trim(itR.Ibymd) = Trim(adR.jrR.Ymd) And (Trim(itR.Ibtime) <> "" And Trim(itR.Ibtime) < "0601") And ibwonAdd = True Then
                 ' Suffix "100" marks admission before 06:01 and applies only when the caller sets
                 ' ibwonAdd. This variant adds no day to Ibwonilsu.
-                bbbb = "1" & Mid(bbbb, 2, 2)
-                If Val(bbbb) > 0 Then adrgGroup = Left(adrgGroup, 5) & Left(bbbb, 3)
+                chbunho = "1" & Mid(chbunho, 2, 2)
+                If Val(chbunho) > 0 Then adrgGroup = Left(adrgGroup, 5) & Left(chbunho, 3)
 
                 If AddHanbangClaimItem(adrgGroup, adR.jrR, jyR2, False, 0, "000", 0, 0, "", itR.dpCode, False, "0", "", adR.jrR.Jinchal, False) Then
                     j = UBound(adR.jyR) + 1
@@ -60,8 +60,8 @@ Partial Public Class clsCalculate
 
             Else
                 itR.Ibwonilsu += 1
-                If Val(bbbb) > 0 Then
-                    adrgGroup = Left(adrgGroup, 5) & Left(bbbb, 3)
+                If Val(chbunho) > 0 Then
+                    adrgGroup = Left(adrgGroup, 5) & Left(chbunho, 3)
                 End If
 
                 If AddHanbangClaimItem(adrgGroup, adR.jrR, jyR2, , 0, "000", 0, 0, "", itR.dpCode, , "0", "", adR.jrR.Jinchal) Then
@@ -77,7 +77,7 @@ Partial Public Class clsCalculate
     End Sub
     Private Sub 급성기임종실입원료H(ByRef adR As calculateDateRecord, ByRef itR As ittRecord, Optional ByRef ibwonAdd As Boolean = False)
         Dim adrgGroup As String
-        Dim bbbb As String = ""
+        Dim chbunho As String = ""
         Dim jyR2 As jyRecord = New jyRecord ' 다른줄만들기
         '2022.11.01
         If Trim(itR.Teymd) = Trim(adR.jrR.Ymd) And (Trim(itR.Tetime) <> "" And Trim(itR.Tetime) < "1800") And Trim(itR.Gubun) = "2" Then
@@ -116,15 +116,15 @@ Partial Public Class clsCalculate
             adrgGroup = "17400"
         End If
 
-        bbbb = "000"
+        chbunho = "000"
         Dim j As Integer
 
 
         If Trim(itR.Gubun) = "2" And Trim(itR.Teymd) = Trim(adR.jrR.Ymd) And Trim(itR.Tetime) >= "1800" Then
             itR.Ibwonilsu += 1
             itR.lastRoomIlsu += 1
-            bbbb = "2" & Mid(bbbb, 2, 2)
-            If Val(bbbb) > 0 Then adrgGroup = Left(adrgGroup, 5) & Left(bbbb, 3)
+            chbunho = "2" & Mid(chbunho, 2, 2)
+            If Val(chbunho) > 0 Then adrgGroup = Left(adrgGroup, 5) & Left(chbunho, 3)
 
 
             If AddHanbangClaimItem(adrgGroup, adR.jrR, jyR2, False, 0, "000", 0, 0, "", itR.dpCode, False, "0", "", adR.jrR.Jinchal) Then
@@ -138,8 +138,8 @@ Partial Public Class clsCalculate
         Else
             If Trim(itR.Ibymd) = Trim(adR.jrR.Ymd) And (Trim(itR.Ibtime) <> "" And Trim(itR.Ibtime) < "0601") And ibwonAdd = True Then
                 ' Same rule as for long-term care, and lastRoomIlsu is not advanced either.
-                bbbb = "1" & Mid(bbbb, 2, 2)
-                If Val(bbbb) > 0 Then adrgGroup = Left(adrgGroup, 5) & Left(bbbb, 3)
+                chbunho = "1" & Mid(chbunho, 2, 2)
+                If Val(chbunho) > 0 Then adrgGroup = Left(adrgGroup, 5) & Left(chbunho, 3)
 
                 If AddHanbangClaimItem(adrgGroup, adR.jrR, jyR2, False, 0, "000", 0, 0, "", itR.dpCode, False, "0", "", adR.jrR.Jinchal, False) Then
                     j = UBound(adR.jyR) + 1
