@@ -257,9 +257,8 @@ Partial Public Class clsCalculate
             For Each tJr As Jr In jrList
                 tYmd = Trim(tJr.Ymd)
                 tChojae = Trim(tJr.Chojae)
-                ' The break test runs only when the date changes, so it sees every row of the
-                ' previous date. If the oldest date in the month lacks 5 or 6, isExit stays False
-                ' and the caller moves on to the month before.
+                ' The break test runs when the date changes, so it sees every row of the previous
+                ' date; the oldest date of the month is tested after the loop.
                 If Trim(tEymd) <> Trim(tYmd) Then
                     If Trim(tEymd) <> "" AndAlso Not tExit Then
                         isExit = True
@@ -276,6 +275,7 @@ Partial Public Class clsCalculate
                         t += 1
                 End Select
             Next
+            If Trim(tEymd) <> "" AndAlso Not tExit Then isExit = True
 
             Return t
         Catch ex As Exception

@@ -200,7 +200,7 @@ Partial Public Class clsCalculate
                 ojyR.Danga = ojyR.Danga + Danga
 
 			Case "50" '산전
-				If Trim(adR.jrR.Ymd) < "20140801" AndAlso Trim(CStr(Danga)) = "1" Then
+				If Trim(adR.jrR.Ymd) < "20140801" Then
 					If Trim(adR.swR.Ghyn) = "Y" Then
 						If UCase(ojyR.ghChk) = "Y" Then
 							ojyR.Sanjung(7) = "5" '공단부담금

@@ -371,8 +371,10 @@ Partial Public Class clsCalculate
             Return result
         Catch ex As Exception
 
-            ' Fields already assigned before the failure keep their values in the returned record.
+            ' Fields already assigned before the failure keep their values in the returned record,
+            ' which is marked "E" so that callers do not take it as read.
             Call pelnodexModCommon.modCommon.ErrLog2(ex.Message, True)
+            result.ReadResult = "E"
             Return result
         End Try
     End Function

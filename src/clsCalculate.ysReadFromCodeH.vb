@@ -317,10 +317,10 @@ beginning:
                 .Etc11 = Trim(dt.Rows(0)("ys_etc11") & "")   '산정특례 코드
                 dt.Dispose() : dt = Nothing
             Catch ex As Exception
-                ' Any failure is only logged. The caller still gets Result, either initialized or
-                ' partly filled, and cannot tell it apart from a successful read by ReadResult
-                ' alone.
+                ' A failed read is logged and marked "E", so callers do not take the partly filled
+                ' record as read.
                 ErrLog2(ex.Message, True)
+                .ReadResult = "E"
             End Try
         End With
 Preend:

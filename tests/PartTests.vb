@@ -4,8 +4,8 @@ Imports pelnodexModCommon
 
 ''' <summary>
 ''' Rules of the parts the jobs read through: resident numbers stored encrypted or plain, the
-''' herbal prescription price, the split-dose daily dose from the month's charge table and the
-''' upgraded room fee of a stay. The rows are the tests' own: charts T4..., codes T4....
+''' herbal prescription price, the split-dose daily dose from the month's charge table, the
+''' upgraded room fee of a stay and the prenatal add-on of a Korean-medicine consultation. The rows are the tests' own: charts T4..., codes T4....
 ''' </summary>
 Public Class PartTests
 
@@ -98,6 +98,20 @@ Public Class PartTests
         itR.Gubun = "2" : itR.Ibymd = ibymd : itR.Teymd = "20240614" : itR.Tetime = tetime : itR.Bscode = "T4B0001"
         calc.bigupIbwonAutoAdd(adR, itR)
         Assert.Equal(added, adR.jyR.Skip(1).Count(Function(j) j.ysCode = "T4ROOM"))
+    End Sub
+
+    ' A Korean-medicine consultation line (item 50) of 10000 at night (C) before 20140801 takes the
+    ' prenatal add-on for the patient (flag 7 "1"), KiYs(46) 30 percent: 13000; from then on none.
+    <Theory>
+    <InlineData("20140731", 13000.0R, "1")>
+    <InlineData("20140801", 10000.0R, "")>
+    Public Sub PrenatalAddOnEndsInAugust2014(ByVal ymd As String, ByVal danga As Double, ByVal flag As String)
+        Dim adR As New calculateDateRecord, ojyR As New jyRecord
+        adR.Initialize() : ojyR.Initialize()
+        adR.jrR.Weibgu = "1" : adR.jrR.Ymd = ymd : adR.kbysR.KiYs(46) = 30
+        ojyR.hCode = "01" : ojyR.mCode = "50" : ojyR.Yakgu = "1" : ojyR.Danga = 10000
+        Call New clsCalculate().sugaCalculateCheckH(adR, ojyR, "C")
+        Assert.Equal({danga.ToString(), flag}, {ojyR.Danga.ToString(), ojyR.Sanjung(7) & ""})
     End Sub
 
 End Class

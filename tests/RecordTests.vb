@@ -200,6 +200,19 @@ Public Class RecordTests
         itT.Initialize() : itT.Chart = "T2IB01"
         calc.ibwonTermCalculate(itT, "01", "20231211", "20240110", "04")
         Assert.Equal({31.0, 1.0, 1.0}, {CDbl(itT.Ibwonilsu), itT.Icuilsu, itT.lastRoomIlsu})
+
+        ' Isolation days (chojae 5 or 6) counted back from 20240502 stop at 20240429, the oldest
+        ' day of April, which has none: 0501 and 0430 count, 0331 does not.
+        modCommon.WorkRecords(1).kSetup4 = "Y"
+        Admission("T2IS01", "20240320", {"20240320", ""})
+        For Each v In {New With {.Ymd = "20240502", .Chojae = "5"}, New With {.Ymd = "20240501", .Chojae = "5"}, New With {.Ymd = "20240430", .Chojae = "6"},
+                       New With {.Ymd = "20240429", .Chojae = "1"}, New With {.Ymd = "20240331", .Chojae = "5"}}
+            Visit("jr" & Left(v.Ymd, 6), "T2IS01", v.Ymd, "1", v.Chojae)
+        Next
+        Dim itI As New ittRecord
+        Assert.True(calc.ibwonReadFromYmd(itI, "T2IS01", "04", "20240502"))
+        Assert.True(calc.ibwonIlsuCalculate(itI, "20240502", "20240531", "01"))
+        Assert.Equal(2, itI.Isoilsu)
     End Sub
 
     ' Two days' results merged into the period's records.
