@@ -5,7 +5,8 @@ Imports pelnodexModCommon
 ''' <summary>
 ''' Rules of the parts the jobs read through: resident numbers stored encrypted or plain, the
 ''' herbal prescription price, the split-dose daily dose from the month's charge table, the
-''' upgraded room fee of a stay and the prenatal add-on of a Korean-medicine consultation. The rows are the tests' own: charts T4..., codes T4....
+''' upgraded room fee of a stay and the prenatal add-on of a Korean-medicine consultation. The
+''' rows are the tests' own: charts T4..., codes T4....
 ''' </summary>
 Public Class PartTests
 
